@@ -256,7 +256,7 @@ Public Class Cht7DayDataPointFileTransfers
                 End If
                 EndTime = ft.DataPoint.HistoryRecord.DateTimeStamp
                 If Category Is Nothing Then
-                    Dim oCat As Cht7DayDataPoint = ft.DataPoint.ToCategorized(Categories)
+                    Dim oCat As ChtDataPoint = ft.DataPoint.ToCategorized(Categories)
                     If Not oCat Is Nothing Then
                         Category = oCat.Category
                     End If
@@ -306,7 +306,7 @@ Public Class Cht7DayDataPointFileTransfers
                 End If
                 EndTime = ft.DataPoint.HistoryRecord.DateTimeStamp
                 If Category Is Nothing Then
-                    Dim oCat As Cht7DayDataPoint = ft.DataPoint.ToCategorized(Categories)
+                    Dim oCat As ChtDataPoint = ft.DataPoint.ToCategorized(Categories)
                     If Not oCat Is Nothing Then
                         Category = oCat.Category
                     End If
@@ -332,7 +332,7 @@ Public Class Cht7DayDataPointFileTransfers
                 ' TransferCount, and set Category only when none exists yet.
                 QueuedTransfer = ft
                 If Category Is Nothing Then
-                    Dim oCat As Cht7DayDataPoint = ft.DataPoint.ToCategorized(Categories)
+                    Dim oCat As ChtDataPoint = ft.DataPoint.ToCategorized(Categories)
                     If Not oCat Is Nothing Then
                         Category = oCat.Category
                     End If

@@ -681,19 +681,19 @@ Public Class ChtByDaysDataPoint
 
                     If mer IsNot Nothing Then
                         Select Case mer.UtilizationRoleId
-                            Case MEvConstants.EMEvUtilizationRoleId.UnknownRole
+                            Case MEvConstants.EMEvUtilizationRoleId.Information
                                 Select Case summaryElapsedTimeType
                                     Case ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.IdleOrNoData
                                         summaryElapsedTimeType = ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.Information
                                 End Select
-                            Case MEvConstants.EMEvUtilizationRoleId.UnplannedBreak
+                            Case MEvConstants.EMEvUtilizationRoleId.InterruptedProduction
                                 Select Case summaryElapsedTimeType
                                     Case ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.NotScheduledForWork _
                                     , ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.IdleOrNoData _
                                     , ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.UnknownBreak
                                         summaryElapsedTimeType = ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.UnplannedBreak
                                 End Select
-                            Case MEvConstants.EMEvUtilizationRoleId.PlannedBreak
+                            Case MEvConstants.EMEvUtilizationRoleId.PlannedDowntime
                                 Select Case summaryElapsedTimeType
                                     Case ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.NotScheduledForWork _
                                     , ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.IdleOrNoData _
@@ -711,7 +711,7 @@ Public Class ChtByDaysDataPoint
                                         summaryElapsedTimeType = ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.Production
                                 End Select
                             ' Stopped records are reported as NotScheduledForWork.
-                            Case MEvConstants.EMEvUtilizationRoleId.Stopped
+                            Case MEvConstants.EMEvUtilizationRoleId.NotScheduledForWork
                                 Select Case summaryElapsedTimeType
                                     Case ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.OutOfShift _
                                     , ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.IdleOrNoData _

@@ -14,6 +14,7 @@ Public MustInherit Class ChtByDaysDataPointsSet
     By7DaysOneMachine
     By1DaySummaryNMachines
     By1DayDetailsOneMachine
+    By7DaysDetailsOneMachine
   End Enum
 #End Region
 

@@ -73,6 +73,7 @@ Partial Public Class ChtMachineDaySummaryTimes
         InShift
         OutOfShift
         NotScheduledForWork
+        UnknownBreak
     End Enum
 
     Private _SummaryElapsedTime As New Dictionary(Of ChtMachineDaySummaryTimes.ESummaryElapsedTimeType, TimeSpan)

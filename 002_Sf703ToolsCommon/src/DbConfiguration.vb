@@ -4,14 +4,17 @@
 ''' </summary>
 Public MustInherit Class DbConfiguration
     Public Enum EDbTypeId
-        Primary
-        History
+        PrimaryDb
+        HistoryDb
     End Enum
 
+    ''' <summary>
+    ''' The member names are written in chart command files (DbProviderId attribute).
+    ''' </summary>
     Public Enum EDbProviderId
         Undefined
-        Jet40
-        SQLServer
+        MicrosoftAccess
+        MicrosoftSqlServer
     End Enum
 
     Public MustOverride ReadOnly Property IsValid() As Boolean

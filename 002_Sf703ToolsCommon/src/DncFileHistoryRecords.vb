@@ -441,7 +441,7 @@ Public Class DncFileHistoryRecords
         strSQLStatement = strBaseWhereClause
 
         ' One connection per call, and Using closes it even if the query throws.
-        Using oConn As New OleDbConnection(modUtility.DbConfig(DbConfiguration.EDbTypeId.History))
+        Using oConn As New OleDbConnection(modUtility.DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
             oConn.Open()
             With oConn.CreateCommand
                 .CommandText = strSQLStatement
@@ -492,7 +492,7 @@ Public Class DncFileHistoryRecords
         iCount = 0
         Dim ptds As DncFileTransferDataPoints
         ptds = DncFileTransferDataPoints.Create(styleId, dtmUpdateTime)
-        Using oConn As New OleDbConnection(modUtility.DbConfig(DbConfiguration.EDbTypeId.History))
+        Using oConn As New OleDbConnection(modUtility.DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
             oConn.Open()
 
             'BEGIN LAST PART-BEFORE TIME WINDOW

@@ -77,7 +77,7 @@ Public Class MEvDataItems
 
         Dim strSql As String = "SELECT * FROM " & SQLDelimit(Me.TableName)
 
-        Using cnActive As New System.Data.OleDb.OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.Primary))
+        Using cnActive As New System.Data.OleDb.OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.PrimaryDb))
             cnActive.Open()
             Dim aCmd As OleDbCommand = cnActive.CreateCommand()
             aCmd.CommandText = "SELECT * FROM " & SQLDelimit(TableName)
@@ -161,9 +161,9 @@ Public Class MEvDataItems
                     ' value type passes Nothing.
                     Dim oValueList As MEvValueList = Nothing
                     Select Case enmValueTypeId
-                        Case MEvConstants.EMEvValueTypeId.StateList
+                        Case MEvConstants.EMEvValueTypeId.State
                             oValueList = GetValueListByRecordId(intRecordId, Me.Parent.StateListDataItem)
-                        Case MEvConstants.EMEvValueTypeId.SessionList
+                        Case MEvConstants.EMEvValueTypeId.Session
                             oValueList = GetValueListByRecordId(intRecordId, Me.Parent.SessionListDataItem)
                     End Select
 
@@ -233,7 +233,7 @@ Public Class MEvDataItems
     ''' Built from the enum member name, so it yields "RecordId"; renaming that member changes
     ''' the id column name.
     ''' </summary>
-    Public ReadOnly Property IdField() As String Implements Sf703ToolsCommon.IMemberContainer.IdField
+    Public ReadOnly Property IdField() As String Implements Sf703ToolsCommon.IMemberItems.IdField
         Get
             Return EFieldName.RecordId.ToString
         End Get
@@ -260,7 +260,7 @@ Public Class MEvDataItems
         End Try
     End Function
 
-    Public Function ItemById(ByVal intId As Integer) As Sf703ToolsCommon.IMemberItem Implements Sf703ToolsCommon.IMemberContainer.ItemById
+    Public Function ItemById(ByVal intId As Integer) As Sf703ToolsCommon.IMemberItem Implements Sf703ToolsCommon.IMemberItems.ItemById
         Refresh()
         Try
             Return m_DictionaryById.Item(intId)

@@ -69,6 +69,28 @@ Public MustInherit Class MEvDataPoints
         NotScheduledForWork
         Combined
         Active
+        ' By-days session categories and the categories the chart code tests.
+        Primary
+        Secondary
+        ProductionNormal
+        ProductionFootNoteA
+        ProductionException
+        InCycle
+        Normal
+        CurrentStatus
+        OutOfShift
+        FeedrateOverrideLevels
+        SpindleOverrideLevels
+        SessionPeriodValidDataStarts
+        SessionPeriodDataPointMissing
+        ' Utilization categories: MachineUtilizationCombined numbers them in this order.
+        Undefined
+        OFFLine
+        Production
+        ProductionCycle
+        SessionCycle
+        Session
+        SessionSetup
     End Enum
 
     Public Enum ESeriesSubCategoryCombined
@@ -85,6 +107,13 @@ Public MustInherit Class MEvDataPoints
         MatchingIdentifierException
         OtherIdentifierException
         NotScheduledForWork
+        ' Utilization: idle (set) and running time of a session, plain or by identifier check.
+        [Set]
+        SetwVerificationA1
+        SetwVerificationA2
+        Running
+        RunningwVerificationA1
+        RunningwVerificationA2
     End Enum
 #End Region
 
@@ -129,6 +158,11 @@ Public MustInherit Class MEvDataPoints
         SevenDay
         Utilization
         OneDay
+        ' The names the bucket layout of Cht7DayDataPointsSet uses: seven day bars, one bar over
+        ' the whole span, one bar for the day.
+        Compressed1Day = SevenDay
+        Summary7Day = Utilization
+        DailyDetail = OneDay
     End Enum
 
     Private _styleId As StyleId = StyleId.SevenDay

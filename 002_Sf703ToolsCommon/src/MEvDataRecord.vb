@@ -1254,6 +1254,85 @@ Public Class MEvDataRecord
         SuppressedByUserId
         SuppressedByUserName
         SuppressedDate
+        ' Columns known only to the edit copy (MEvDataRecords.SaveChanges) and to the replace
+        ' update (EditStatus, EditTimeStamp, UserName, UserId).
+        ActionStatusConditionText
+        ActualSeconds
+        AlarmMessageId
+        AlarmNumber
+        AlarmText
+        CncName
+        CncSerialNumber
+        CurrentIdentifierCycleNumber
+        CurrentIdentifierCycleStartSerialNumber
+        CurrentIdentifierObjectId
+        CurrentIdentifierObjectName
+        DataItemLabel
+        EditEndId
+        EditId
+        EditStatus
+        EditTimeStamp
+        EditedIdObjectNominalCycleTime
+        EditedIdentifierObjectCycleNumber
+        EditedIdentifierObjectCycleStartSerialNumber
+        EditedIdentifierObjectName
+        EditedIdentifierObjectNumber
+        EditedInformationProductionCycleTime
+        EditedInterruptedProductionCycleTime
+        EditedNotScheduledForWorkCycleTime
+        EditedPlannedDowntimeCycleTime
+        EditedProductionCycleTime
+        EditedProductionRunTime
+        EditedTimeStamp
+        EditedValueRoleId
+        ElapsedTimeLabel
+        ElapsedTimeName
+        ElapsedTimeValue
+        EventValueChoice
+        GoodPartsThisCycle
+        IdObjectCycleNumber
+        IdentifierObjectCycleStartSerialNumber
+        IdentifierObjectTypeName
+        IdleTimeLabel
+        IdleTimeName
+        IdleTimeValue
+        IsCurrent
+        MachineId
+        NextIdleElapsedTimeFractionOfDay
+        NextIdleElapsedTimeTotalDays
+        NextIdleElapsedTimeTotalSeconds
+        NominalSeconds
+        OperatorLabel
+        OriginalId
+        PreviousCurrentIdentifierCycleNumber
+        PreviousCurrentIdentifierCycleStartSerialNumber
+        PreviousCurrentIdentifierObjectId
+        PreviousCurrentIdentifierObjectName
+        PreviousDateTimeStamp
+        SessionExplanation
+        Shadowed
+        TotalSecondsSinceLastUpdate
+        TotalSecondsUntilNextUpdate
+        UserId
+        UserName
+        ValueReason
+        VarEventLabel
+        VarEventName
+        VarEventTimeStamp
+        VarEventValueCsv
+        VarFloatLabel
+        VarFloatName
+        VarFloatUnits
+        VarFloatValue
+        VarIntegerLabel
+        VarIntegerName
+        VarIntegerUiType
+        VarIntegerUnits
+        VarStringLabel
+        VarStringName
+        VarStringValue
+        ' Not a column.
+        Undefined
     End Enum
 
 #Region "DataValue subclass for type, role, data and status as well as analysis properties"
@@ -1295,8 +1374,8 @@ Public Class MEvDataRecord
 
         Public Function DataValueToString() As String
             Select Case Me.DataTypeId
-                Case MEvConstants.EMEvValueDataTypeId.Integer : Return Me.DataAsFloat.ToString
-                Case MEvConstants.EMEvValueDataTypeId.Float : Return Me.DataAsInteger.ToString
+                Case MEvConstants.EMEvValueDataTypeId.Integer : Return Me.DataAsInteger.ToString
+                Case MEvConstants.EMEvValueDataTypeId.Float : Return Me.DataAsFloat.ToString
                 Case Else : Return Me.DataAsText
             End Select
         End Function

@@ -442,7 +442,7 @@ Public Class MEvDataRecords
                     & " FROM " & SQLDelimit(TableName) _
                     & strWhereConditions & strOrderSpecification
 
-                Using oCnn1 As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.History))
+                Using oCnn1 As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
 
                     oCnn1.Open()
 
@@ -491,7 +491,7 @@ Public Class MEvDataRecords
                 ' query data rows and sum
                 '
 
-                Using cnnHistory As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.History))
+                Using cnnHistory As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
                     cnnHistory.Open()
 
                     Dim sql As String = strQuery & strWhereConditions & strOrderSpecification
@@ -1286,10 +1286,10 @@ Public Class MEvDataRecords
         Select Case enmTypeId
             Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By7DaysOneMachine
                 Return Build7DayDataPointsSet(itemStatus, dtmUpdateTime, oShift)
-            Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By1DayDetailsOneMachine
+            Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By1DaySummaryNMachines
                 Return BuildMachineDaySummaryDataPointsSet(itemStatus, dtmUpdateTime, oShift)
 
-            Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By7DaysDetailsOneMachine
+            Case ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By1DayDetailsOneMachine
                 Return BuildMachineDayDetailsDataPointsSet(itemStatus, dtmUpdateTime, oShift)
         End Select
         Return Nothing
@@ -1597,7 +1597,7 @@ Public Class MEvDataRecords
 
         Debug.Print("-----Completed records: " & vbCrLf & strQuery)
 
-        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.History))
+        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
 
             oCnn.Open()
 
@@ -1821,7 +1821,7 @@ Public Class MEvDataRecords
                                             & " >= " & SQLDateTime(dbdpsDayBreakDown.StartDate) _
                                             & " ORDER BY " & SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString)
 
-        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.History))
+        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
 
             oCnn.Open()
 
@@ -1959,7 +1959,7 @@ Public Class MEvDataRecords
                 Select Case dr.Value.RoleId
                     Case MEvConstants.EMEvValueRoleId.SessionOpen
                         Return dr
-                    Case MEvConstants.EMEvValueRoleId.SessionClose, MEvConstants.EMEvValueRoleId.MarkRecord
+                    Case MEvConstants.EMEvValueRoleId.SessionClose, MEvConstants.EMEvValueRoleId.SessionMark
                         '
                         ' the serial numbers point to the end record. They must now point to the original begin record
                         '
@@ -1983,7 +1983,7 @@ Public Class MEvDataRecords
             & " = " & SQLQuote(strEndSerialNumber) _
             & vbCrLf & "AND " & SQLDelimit(MEvDataRecord.EFieldId.EditStatusId.ToString) _
             & " = " & MEvConstants.EMEvEditStatusId.Current.ToString("d")
-        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.History))
+        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
             oCnn.Open()
 
             Dim oCommand As OleDbCommand = oCnn.CreateCommand()
@@ -2058,13 +2058,13 @@ Public Class MEvDataRecords
             & "WHERE " & SQLDelimit(MEvDataRecord.EFieldId.StartSerialNumber.ToString) _
             & " = " & SQLQuote(strStartSerialNumber) _
             & vbCrLf & "AND " & SQLDelimit(MEvDataRecord.EFieldId.ValueRoleId.ToString) _
-            & " = " & CType(MEvConstants.EMEvValueRoleId.MarkRecord, Integer) _
+            & " = " & CType(MEvConstants.EMEvValueRoleId.SessionMark, Integer) _
             & vbCrLf & "AND " & SQLDelimit(MEvDataRecord.EFieldId.EditStatusId.ToString) _
             & " = " & MEvConstants.EMEvEditStatusId.Current.ToString("d") _
             & vbCrLf & "ORDER BY " & SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString) _
             & "," & SQLDelimit(MEvDataRecord.EFieldId.Id.ToString)
 
-        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.History))
+        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
             oCnn.Open()
 
             Dim oCommand As OleDbCommand = oCnn.CreateCommand()
@@ -2126,7 +2126,7 @@ Public Class MEvDataRecords
             & " = " & MEvConstants.EMEvEditStatusId.Current.ToString("d") _
             & GetEditedFilterClause(editedFilter)
         '
-        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.History))
+        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
             oCnn.Open()
 
             Dim oCommand As OleDbCommand = oCnn.CreateCommand()
@@ -2186,7 +2186,7 @@ Public Class MEvDataRecords
             & vbCrLf & "ORDER BY " & SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString) _
             & " DESC"
         '
-        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.History))
+        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
             oCnn.Open()
 
             Dim oCommand As OleDbCommand = oCnn.CreateCommand()
@@ -2230,7 +2230,7 @@ Public Class MEvDataRecords
             & " = " & vrid.ToString("d") _
             & vbCrLf & "ORDER BY " & SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString)
         '
-        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.History))
+        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
             oCnn.Open()
 
             Dim oCommand As OleDbCommand = oCnn.CreateCommand()
@@ -2297,7 +2297,7 @@ Public Class MEvDataRecords
             & " = " & MEvConstants.EMEvEditStatusId.Current.ToString("d") _
             & GetEditedFilterClause(editedFilter)
 
-        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.History))
+        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
             oCnn.Open()
 
             Dim oCommand As OleDbCommand = oCnn.CreateCommand()
@@ -2364,7 +2364,7 @@ Public Class MEvDataRecords
             = "SELECT COUNT(*) " _
             & GetSessionFilterByRoleFromWhere(di, im, startTime, endTime, roleId, EGetSessionFilterByRoleFromWhereModeId.Standard, editedFilter)
 
-        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.History))
+        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
             oCnn.Open()
 
             Dim oCommand As OleDbCommand = oCnn.CreateCommand()
@@ -2419,7 +2419,7 @@ Public Class MEvDataRecords
             & GetSessionFilterByRoleFromWhere(di, im, startTime, endTime, MEvConstants.EMEvValueRoleId.SessionClose, EGetSessionFilterByRoleFromWhereModeId.IfSessionEndIncludeSessionStart, editedFilter) _
             & vbCrLf & "ORDER BY " & SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString) & ", " & SQLDelimit(MEvDataRecord.EFieldId.Id.ToString)
 
-        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.History))
+        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
             oCnn.Open()
 
             Dim oCommand As OleDbCommand = oCnn.CreateCommand()
@@ -2467,7 +2467,7 @@ Public Class MEvDataRecords
             & GetSessionFilterByRoleFromWhere(di, im, startTime, endTime, MEvConstants.EMEvValueRoleId.SessionClose, EGetSessionFilterByRoleFromWhereModeId.Standard, editedFilter) _
             & vbCrLf & "ORDER BY " & SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString) & ", " & SQLDelimit(MEvDataRecord.EFieldId.Id.ToString)
 
-        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.History))
+        Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
             oCnn.Open()
 
             Dim oCommand As OleDbCommand = oCnn.CreateCommand()
@@ -2632,7 +2632,7 @@ Public Class MEvDataRecords
         ' is that re-read copy, or Nothing when no current row is found or an exception
         ' reaches the outer catch.
         Try
-            Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.History))
+            Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
                 Dim strInsert As String
                 Dim nInsert As Integer
                 oCnn.Open()
@@ -2971,8 +2971,10 @@ Public Class MEvDataRecords
                 ' Values are read with typed getters. A null or differently typed value throws
                 ' and reaches the catch, which returns False so that the column is omitted
                 ' from the copy.
+                ' The copy gets its own Id from the table: the original's Id would clash with
+                ' it, and the replace update selects the original by Id.
                 Case MEvDataRecord.EFieldId.Id
-                    value = oDataReader.GetInt32(i).ToString
+                    Return False
                 Case MEvDataRecord.EFieldId.SerialNumber
                     value = SQLQuote(oDataReader.GetString(i))
                 Case MEvDataRecord.EFieldId.CurrentIdentifierObjectId
@@ -3125,8 +3127,10 @@ Public Class MEvDataRecords
                 ' written even where the original is null.
                 Case MEvDataRecord.EFieldId.IsCurrent
                     value = SQLBoolean(False)
+                ' One more than the original's version, so the copy counts as edited
+                ' (EEditedFilter.CurrentEdited tests RecordVersion > 1).
                 Case MEvDataRecord.EFieldId.RecordVersion
-                    value = "0"
+                    value = (oDataReader.GetInt32(i) + 1).ToString
                 ' The NextIdle values come from the caller. The mark builder passes
                 ' TimeSpan.Zero, so a mark copy gets 0 here. Example: 900 s gives "900" and 0
                 ' days.
@@ -4031,6 +4035,11 @@ Public Class MEvDataRecords
         CurrentAll
         CurrentEdited
         CurrentOriginal
+        ''' <summary>
+        ''' ZalvaNix's names for the same filters: unedited records only, edited records only.
+        ''' </summary>
+        DefaultOnly = CurrentOriginal
+        EditedOnly = CurrentEdited
     End Enum
 
     Private Enum EGetSessionFilterByRoleFromWhereModeId

@@ -98,7 +98,7 @@ Public Class MEvStateDataPoint
     Get
       With MyBase.EvDataRecord
         Select Case .Value.RoleId
-          Case MEvConstants.EMEvValueRoleId.StateEnd
+          Case MEvConstants.EMEvValueRoleId.StateEndElapsedTime
             If .ElapsedTime.Exists Then
               Return .ElapsedTime.StartTime
             Else
@@ -136,7 +136,7 @@ Public Class MEvStateDataPoint
   ''' <summary>
   ''' Returns Nothing when either the record or the category is Nothing.
   ''' </summary>
-  Public Shared Function CreateCategorized(ByVal r As MEvDataRecord, ByVal oShift As MEvShift, ByVal c As Cht7DayDataCategory) As MEvStateDataPoint
+  Public Overloads Shared Function CreateCategorized(ByVal r As MEvDataRecord, ByVal oShift As MEvShift, ByVal c As Cht7DayDataCategory) As MEvStateDataPoint
     If r Is Nothing Then
       Return Nothing
     ElseIf c Is Nothing Then
@@ -397,7 +397,7 @@ Public Class MEvStateDataPoints
               Select Case MEvDP.EvDataRecord.Value.RoleId
                 Case MEvConstants.EMEvValueRoleId.GoodPartEnd
                   dtmDurationsSpanned = True
-                Case MEvConstants.EMEvValueRoleId.StateEnd
+                Case MEvConstants.EMEvValueRoleId.StateEndElapsedTime
                   dtmDurationsSpanned = dtmDurationEnd < MEvDP.StateEnd
               End Select
               If dtmDurationsSpanned Then

@@ -78,7 +78,7 @@ Public Class MEvStateList
   End Function
   Public Overloads Function Equals(ByVal obj As MEvStateList) As Boolean
     If Me.IsValidType(obj) Then
-      Return Me.Equals(obj)
+      Return Me.RecordId = obj.RecordId
     Else
       Return False
     End If
@@ -182,7 +182,7 @@ Public Class MEvStateList
       Return m_Parent
     End Get
     Set(ByVal Value As MEvStateLists)
-
+      m_Parent = Value
     End Set
   End Property
 

@@ -77,7 +77,7 @@ Public Class MEvStateLists
       IsRefreshed = True
       Me.Clear()
       m_DictionaryRecordId.Clear()
-      Using cn As New OleDb.OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.Primary))
+      Using cn As New OleDb.OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.PrimaryDb))
         cn.Open()
         With cn.CreateCommand
           .CommandText = "SELECT * FROM " & SQLDelimit(Me.TableName)

@@ -68,7 +68,7 @@ Public Class MachineTools
         Me.m_Dictionary.Clear()
         Dim strSql As String
 
-        Using oConnection As New Data.OleDb.OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.Primary))
+        Using oConnection As New Data.OleDb.OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.PrimaryDb))
             oConnection.Open()
             strSql = "SELECT * FROM " & SQLDelimit(Me.TableName)
 
@@ -98,6 +98,18 @@ Public Class MachineTools
             Return m_cnctscTable
         End Get
     End Property
+
+    Public Shared Function Create() As MachineTools
+        Return New MachineTools
+    End Function
+
+    ''' <summary>
+    ''' Loads the table on first use, like ItemByKey. An unknown id returns Nothing.
+    ''' </summary>
+    Public Function ItemById(ByVal intId As Integer) As MachineTool
+        If Not Me.IsInitialized Then Me.Refresh()
+        Return TryCast(Me.Find(Function(mtb As MachineToolBase) mtb.Id = intId), MachineTool)
+    End Function
 
 End Class
 

@@ -276,9 +276,20 @@ Public Class MachineUtilizationCombined
     ''' stays.
     ''' </summary>
     Private Sub MakeCategories()
+        Dim oCats As Cht7DayDataCategories = CreateCategories()
+        If oCats IsNot Nothing Then
+            Me.Categories = oCats
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The categories of MakeCategories; MEvSessionDataPoints uses them too, so that the points'
+    ''' category numbers index this set.
+    ''' </summary>
+    Friend Shared Function CreateCategories() As Cht7DayDataCategories
         Dim oMES As ChartFilter = Parameters.Filter
         If oMES Is Nothing Then
-            Return
+            Return Nothing
         End If
 
         ' The event identifier counts only when it is enabled and its value is not empty;
@@ -356,8 +367,8 @@ Public Class MachineUtilizationCombined
         Next
 
         ' Categories is replaced only after the whole set is built.
-        Me.Categories = oCats
-    End Sub
+        Return oCats
+    End Function
 
     ''' <summary>This Property gets the tool tip text of the specified category.</summary>
     ''' <param name="oCategory">The MeasurementCategory for which the tool tip is needed.</param>

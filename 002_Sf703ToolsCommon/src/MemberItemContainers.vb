@@ -129,7 +129,7 @@ Public Class MemberItemContainers
 
         Try
 
-            Using oConnection As New Data.OleDb.OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.Primary))
+            Using oConnection As New Data.OleDb.OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.PrimaryDb))
                 oConnection.Open()
 
                 Dim cmd As Data.OleDb.OleDbCommand = oConnection.CreateCommand()

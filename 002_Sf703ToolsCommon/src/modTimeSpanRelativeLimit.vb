@@ -1,4 +1,4 @@
-Imports Sf703ToolsCommon.modUtility
+Imports Sf703ToolsCommon.Utility
 
 #Region "Time Span Relative Limit Module"
 
@@ -76,8 +76,8 @@ Friend Module modTimeSpanRelativeLimit
    '------------------------------------------------------------
    Public Function GetTimeSpanRelativeLimit(ByVal dtmNow As Date, _
                                             ByVal enmChoice As ChartFilterTimeSpan.ETimeSpanChoice, _
-                                            ByVal enmStartOfDayTimeStyle As ChartFilterTimeSpan.EReportFilterStartOfDayTimeStyleId, _
-                                            ByVal enmYearQuarterMonthStyle As ChartFilterTimeSpan.EReportFilterYearQuarterMonthStyleId, _
+                                            ByVal enmStartOfDayTimeStyle As ZenvoRio.Configuration.ReportFilterStartOfDayTimeStyleIdEnum, _
+                                            ByVal enmYearQuarterMonthStyle As ZenvoRio.Configuration.ReportFilterYearQuarterMonthStyleIdEnum, _
                                             ByRef rdtmStart As Date, _
                                             ByRef rblnEnd As Boolean, _
                                             ByRef rdtmEnd As Date) As Boolean
@@ -200,24 +200,24 @@ Friend Module modTimeSpanRelativeLimit
     ''' (2) month. L454 gives 4 and 9, L544 gives 5 and 9, and any other value gives 4 and 8. The
     ''' quarter's first month, 0, falls through to 0.
     ''' </summary>
-    Private Function MonthInQuarterToFiscalQuarterMonthFirstWeekOffset(ByVal intMonthInQuarter As Integer, ByVal enmQML As SfConstants.EReportFilterFiscalQuarterMonthLengthsId) As Integer
+    Private Function MonthInQuarterToFiscalQuarterMonthFirstWeekOffset(ByVal intMonthInQuarter As Integer, ByVal enmQML As ZenvoRio.Configuration.ReportFilterFiscalQuarterMonthLengthsIdEnum) As Integer
         '*  Return the FQ/FM First week offset for the specified relative month into
         '*  its fiscal quarter.
         Select Case intMonthInQuarter
             Case 1
                 Select Case enmQML
-                    Case SfConstants.EReportFilterFiscalQuarterMonthLengthsId.L454
+                    Case ZenvoRio.Configuration.ReportFilterFiscalQuarterMonthLengthsIdEnum.Weeks_4_5_4
                         Return 4
-                    Case SfConstants.EReportFilterFiscalQuarterMonthLengthsId.L544
+                    Case ZenvoRio.Configuration.ReportFilterFiscalQuarterMonthLengthsIdEnum.Weeks_5_4_4
                         Return 5
                     Case Else
                         Return 4
                 End Select
             Case 2
                 Select Case enmQML
-                    Case SfConstants.EReportFilterFiscalQuarterMonthLengthsId.L454
+                    Case ZenvoRio.Configuration.ReportFilterFiscalQuarterMonthLengthsIdEnum.Weeks_4_5_4
                         Return 9
-                    Case SfConstants.EReportFilterFiscalQuarterMonthLengthsId.L544
+                    Case ZenvoRio.Configuration.ReportFilterFiscalQuarterMonthLengthsIdEnum.Weeks_5_4_4
                         Return 9
                     Case Else
                         Return 8
@@ -232,23 +232,23 @@ Friend Module modTimeSpanRelativeLimit
     ''' no part here. LSame gives 5 and 9 (months of 5-4-5 weeks), LOneMore gives 5 and 10 (5-5-4),
     ''' and any other value gives 4 and 9 (4-5-5).
     ''' </summary>
-    Private Function MonthInQuarterToLongFiscal4thQuarterMonthFirstWeekOffset(ByVal intMonthInQuarter As Integer, ByVal enmL4QML As SfConstants.EReportFilterLongFiscal4thQuarterMonthLengthsId) As Integer
+    Private Function MonthInQuarterToLongFiscal4thQuarterMonthFirstWeekOffset(ByVal intMonthInQuarter As Integer, ByVal enmL4QML As ZenvoRio.Configuration.ReportFilterLongFiscal4thQuarterMonthLengthsIdEnum) As Integer
         '*  Return the FQ/FM First week offset for the specified relative month into
         '*  its fiscal quarter.
         Select Case intMonthInQuarter
             Case 1
                 Select Case enmL4QML
-                    Case SfConstants.EReportFilterLongFiscal4thQuarterMonthLengthsId.LSame, _
-                         SfConstants.EReportFilterLongFiscal4thQuarterMonthLengthsId.LOneMore
+                    Case ZenvoRio.Configuration.ReportFilterLongFiscal4thQuarterMonthLengthsIdEnum.Weeks_5_4_5, _
+                         ZenvoRio.Configuration.ReportFilterLongFiscal4thQuarterMonthLengthsIdEnum.Weeks_5_5_4
                         Return 5
                     Case Else
                         Return 4
                 End Select
             Case 2
                 Select Case enmL4QML
-                    Case SfConstants.EReportFilterLongFiscal4thQuarterMonthLengthsId.LSame
+                    Case ZenvoRio.Configuration.ReportFilterLongFiscal4thQuarterMonthLengthsIdEnum.Weeks_5_4_5
                         Return 9
-                    Case SfConstants.EReportFilterLongFiscal4thQuarterMonthLengthsId.LOneMore
+                    Case ZenvoRio.Configuration.ReportFilterLongFiscal4thQuarterMonthLengthsIdEnum.Weeks_5_5_4
                         Return 10
                     Case Else
                         Return 9
@@ -265,8 +265,8 @@ Friend Module modTimeSpanRelativeLimit
    ''' </summary>
    Private Function MonthOffsetToFiscalMonthFirstWeekOffset(ByVal intOffsetMonth As Integer, _
                                                              ByVal blnIsLongYear As Boolean, _
-                                                             ByVal enmQML As SfConstants.EReportFilterFiscalQuarterMonthLengthsId, _
-                                                             ByVal enmL4QML As SfConstants.EReportFilterLongFiscal4thQuarterMonthLengthsId) As Integer
+                                                             ByVal enmQML As ZenvoRio.Configuration.ReportFilterFiscalQuarterMonthLengthsIdEnum, _
+                                                             ByVal enmL4QML As ZenvoRio.Configuration.ReportFilterLongFiscal4thQuarterMonthLengthsIdEnum) As Integer
       '*  Return the fiscal quarter month offset in weeks based on the month offset, year
       '*  type and fiscal quarter month definition choice.
       '*
@@ -313,13 +313,13 @@ Friend Module modTimeSpanRelativeLimit
         '*  time value of the resulting year start is that of the passed in reference
         '*  date.
         Select Case MyData.Configuration.ReportFilterFiscalYearStyle
-            Case SfConstants.EReportFilterFiscalYearStyleId.FiscalYearEndsWithNamedMonthLastFullWeek
+            Case ZenvoRio.Configuration.ReportFilterFiscalYearStyleIdEnum.FiscalYearEndsWithNamedMonthLastFullWeek
                 Return ReferenceDateToYearStartEndWithNamedMonthLastWeekday(dtmReference)
-            Case SfConstants.EReportFilterFiscalYearStyleId.FiscalYearEndsWithNamedMonthNearestWeekday
+            Case ZenvoRio.Configuration.ReportFilterFiscalYearStyleIdEnum.FiscalYearEndsWithNamedMonthNearestWeekday
                 Return ReferenceDateToYearStartEndWithNamedMonthNearestWeekDay(dtmReference)
-            Case SfConstants.EReportFilterFiscalYearStyleId.FiscalYearStartsWithNamedMonthFirstFullWeek
+            Case ZenvoRio.Configuration.ReportFilterFiscalYearStyleIdEnum.FiscalYearStartsWithNamedMonthFirstFullWeek
                 Return ReferenceDateToYearStartStartWithNamedMonthFirstFullWeek(dtmReference)
-            Case SfConstants.EReportFilterFiscalYearStyleId.FiscalYearStartsWithNamedMonthFirstWeekContaining4Days
+            Case ZenvoRio.Configuration.ReportFilterFiscalYearStyleIdEnum.FiscalYearStartsWithNamedMonthFirstWeekContaining4Days
                 Return ReferenceDateToYearStartStartWithNamedMonthFirstWeekContaining4Days(dtmReference)
             Case Else
                 '*  Can't do it.  Perhaps the calling function handles the specific case of
@@ -335,7 +335,7 @@ Friend Module modTimeSpanRelativeLimit
         '*  configured weekday containing or immediately preceding it and
         '*  return the start of that week plus one day (the day following
         '*  the configured last day).
-        Dim enmDayOfWeekId As SfConstants.EReportFilterDayOfWeekId = _
+        Dim enmDayOfWeekId As ZenvoRio.Configuration.ReportFilterDayOfWeekIdEnum = _
            MyData.Configuration.ReportFilterLastDayOfWeek
         Dim ewednesday As FirstDayOfWeek = _
            SfConstants.ReportFilterDayOfWeekIdToFirstDayOfWeek(enmDayOfWeekId)
@@ -373,7 +373,7 @@ Friend Module modTimeSpanRelativeLimit
         '*  identified by the configured last day of week and return the
         '*  start of that week plus one day (the day following the last day
         '*  of the week).
-        Dim enmDayOfWeekId As SfConstants.EReportFilterDayOfWeekId = _
+        Dim enmDayOfWeekId As ZenvoRio.Configuration.ReportFilterDayOfWeekIdEnum = _
            MyData.Configuration.ReportFilterLastDayOfWeek
         Dim ewednesday As FirstDayOfWeek = _
            SfConstants.ReportFilterDayOfWeekIdToFirstDayOfWeek(enmDayOfWeekId)
@@ -416,7 +416,7 @@ Friend Module modTimeSpanRelativeLimit
         '*  before the reference date then return the day immediately after
         '*  the containing week's configured last day of the week (i.e. the first
         '*  date of a new week).
-        Dim enmDayOfWeekId As SfConstants.EReportFilterDayOfWeekId = _
+        Dim enmDayOfWeekId As ZenvoRio.Configuration.ReportFilterDayOfWeekIdEnum = _
            MyData.Configuration.ReportFilterFirstDayOfWeek
         Dim ewednesday As FirstDayOfWeek = _
            SfConstants.ReportFilterDayOfWeekIdToFirstDayOfWeek(enmDayOfWeekId)
@@ -443,7 +443,7 @@ Friend Module modTimeSpanRelativeLimit
         '*  more than three days prior to the reference date then return the
         '*  first day of the next week (the week with the first weekday after
         '*  the reference date).
-        Dim enmDayOfWeekId As SfConstants.EReportFilterDayOfWeekId = _
+        Dim enmDayOfWeekId As ZenvoRio.Configuration.ReportFilterDayOfWeekIdEnum = _
            MyData.Configuration.ReportFilterFirstDayOfWeek
         Dim ewednesday As FirstDayOfWeek = _
            SfConstants.ReportFilterDayOfWeekIdToFirstDayOfWeek(enmDayOfWeekId)
@@ -477,14 +477,14 @@ Friend Module modTimeSpanRelativeLimit
    ''' time of day is still before that time. Example: with 06:00 configured and the clock at 03:00,
    ''' day D becomes D-1 at 06:00. Any other style returns dtmValue unchanged.
    ''' </summary>
-   Private Function StartOfDayTime(ByVal dtmValue As Date, ByVal enmStartOfDayTimeStyle As ChartFilterTimeSpan.EReportFilterStartOfDayTimeStyleId) As Date
+   Private Function StartOfDayTime(ByVal dtmValue As Date, ByVal enmStartOfDayTimeStyle As ZenvoRio.Configuration.ReportFilterStartOfDayTimeStyleIdEnum) As Date
       '*  Return the adjusted time value based on the the specified value and the configuraation
       '*  parameters of configured time of day of the Start-of-Day and Start-of-Day-Reporting.
 
       '*  The reporting Start-of-Date is later in the day than midnight, use its time
       '*  and go back a day if reporting time has not yet occured today.
       Select Case enmStartOfDayTimeStyle
-         Case ChartFilterTimeSpan.EReportFilterStartOfDayTimeStyleId.ReportStartOfDay
+         Case ZenvoRio.Configuration.ReportFilterStartOfDayTimeStyleIdEnum.ReportStartOfDay
             '*  Update the time of day of the start of the day in the result
             '*  value.
             Dim dtmStartOfReportsDay As Date = MyData.Configuration.ReportFilterStartOfDayTime
@@ -504,8 +504,8 @@ Friend Module modTimeSpanRelativeLimit
    End Function
 
     Private Sub UpdateTimeSpans(ByVal dtmNow As Date, _
-                                ByVal enmStartOfDayTimeStyle As ChartFilterTimeSpan.EReportFilterStartOfDayTimeStyleId, _
-                                ByVal enmYearQuarterMonthStyle As ChartFilterTimeSpan.EReportFilterYearQuarterMonthStyleId)
+                                ByVal enmStartOfDayTimeStyle As ZenvoRio.Configuration.ReportFilterStartOfDayTimeStyleIdEnum, _
+                                ByVal enmYearQuarterMonthStyle As ZenvoRio.Configuration.ReportFilterYearQuarterMonthStyleIdEnum)
         '*  Update the reference date and time values for timespan limitvalues.
         '*  This must be done each time the time span division type is fiscal
         '*  and the configured style has changed becaus these boundaries
@@ -523,7 +523,7 @@ Friend Module modTimeSpanRelativeLimit
         '*  the dtmStartOfReportsDay time onto the new start of
         '*  the current week.
       Dim enmfirstDay As FirstDayOfWeek
-      Dim enmDayOfWeekId As SfConstants.EReportFilterDayOfWeekId
+      Dim enmDayOfWeekId As ZenvoRio.Configuration.ReportFilterDayOfWeekIdEnum
       enmDayOfWeekId = MyData.Configuration.ReportFilterFirstDayOfWeek
       enmfirstDay = SfConstants.ReportFilterDayOfWeekIdToFirstDayOfWeek(enmDayOfWeekId)
       m_dtmThisWeek = dtmNow.Date
@@ -541,12 +541,12 @@ Friend Module modTimeSpanRelativeLimit
         '*  forgot at the moment why), this function will maintain that the Year and Quarter
         '*  have to be calculated that way even if the fiscal year uses calendar month
       Select Case enmYearQuarterMonthStyle
-         Case ChartFilterTimeSpan.EReportFilterYearQuarterMonthStyleId.Fiscal
+         Case ZenvoRio.Configuration.ReportFilterYearQuarterMonthStyleIdEnum.Fiscal
             Select Case MyData.Configuration.ReportFilterFiscalYearStyle
-               Case SfConstants.EReportFilterFiscalYearStyleId.FiscalYearEndsWithNamedMonthLastFullWeek, _
-                    SfConstants.EReportFilterFiscalYearStyleId.FiscalYearEndsWithNamedMonthNearestWeekday, _
-                    SfConstants.EReportFilterFiscalYearStyleId.FiscalYearStartsWithNamedMonthFirstFullWeek, _
-                    SfConstants.EReportFilterFiscalYearStyleId.FiscalYearStartsWithNamedMonthFirstWeekContaining4Days
+               Case ZenvoRio.Configuration.ReportFilterFiscalYearStyleIdEnum.FiscalYearEndsWithNamedMonthLastFullWeek, _
+                    ZenvoRio.Configuration.ReportFilterFiscalYearStyleIdEnum.FiscalYearEndsWithNamedMonthNearestWeekday, _
+                    ZenvoRio.Configuration.ReportFilterFiscalYearStyleIdEnum.FiscalYearStartsWithNamedMonthFirstFullWeek, _
+                    ZenvoRio.Configuration.ReportFilterFiscalYearStyleIdEnum.FiscalYearStartsWithNamedMonthFirstWeekContaining4Days
                   UpdateTimeSpansFiscalYearFiscalMonths(dtmNow, enmStartOfDayTimeStyle)
                Case Else
                   UpdateTimeSpansFiscalYearCalendarMonths(dtmNow, enmStartOfDayTimeStyle, MyData.Configuration.ReportFilterFiscalYearPeriod + 1)
@@ -625,7 +625,7 @@ Friend Module modTimeSpanRelativeLimit
     ''' intFirstMonth is 1-based, and 1 gives calendar years. If the year start in dtmNow's calendar
     ''' year, with its start-of-day time, is still ahead, the previous year is used.
     ''' </summary>
-    Private Sub UpdateTimeSpansFiscalYearCalendarMonths(ByVal dtmNow As Date, ByVal enmStartOfDayTimeStyle As ChartFilterTimeSpan.EReportFilterStartOfDayTimeStyleId, ByVal intFirstMonth As Integer)
+    Private Sub UpdateTimeSpansFiscalYearCalendarMonths(ByVal dtmNow As Date, ByVal enmStartOfDayTimeStyle As ZenvoRio.Configuration.ReportFilterStartOfDayTimeStyleIdEnum, ByVal intFirstMonth As Integer)
         '*  The fiscal years are just the calendar year beginning on the inptut month.
 
         '*  Use the application configuration to establish the start day of the week
@@ -663,7 +663,7 @@ Friend Module modTimeSpanRelativeLimit
     ''' year is long.
     ''' </summary>
     Private Sub UpdateTimeSpansFiscalYearFiscalMonths(ByVal dtmNow As Date, _
-                                                      ByVal enmStartOfDayTimeStyle As ChartFilterTimeSpan.EReportFilterStartOfDayTimeStyleId)
+                                                      ByVal enmStartOfDayTimeStyle As ZenvoRio.Configuration.ReportFilterStartOfDayTimeStyleIdEnum)
         '*  The fiscal years are fiscal years built out of calendar or
         '*  fiscal months beginning with the configured year begin month.
 
@@ -701,9 +701,9 @@ Friend Module modTimeSpanRelativeLimit
       m_dtmLastYearStart = StartOfDayTime(dtmLastYearFromCenter, enmStartOfDayTimeStyle)
 
         '*  Get the fiscal quarter month options that are possible.
-        Dim enmQML As SfConstants.EReportFilterFiscalQuarterMonthLengthsId = _
+        Dim enmQML As ZenvoRio.Configuration.ReportFilterFiscalQuarterMonthLengthsIdEnum = _
            MyData.Configuration.ReportFilterFiscalQuarterMonthLengths
-        Dim enmL4QML As SfConstants.EReportFilterLongFiscal4thQuarterMonthLengthsId = _
+        Dim enmL4QML As ZenvoRio.Configuration.ReportFilterLongFiscal4thQuarterMonthLengthsIdEnum = _
            MyData.Configuration.ReportFilterLongFiscal4thQuarterMonthLengths
 
         '*  Get indicators of whether last and this year are long.

@@ -6,7 +6,10 @@ Imports System.Xml.Serialization
 #End Region
 
 #Region "   modUtility"
-Friend Module modUtility
+''' <summary>
+''' Called as Sf703ToolsCommon.Utility by ZalvaNix; the project imports it as modUtility too.
+''' </summary>
+Public Module Utility
 
 #Region "Constants & Fields"
    Private Const m_strcAttributeEnabled As String = "Enabled"

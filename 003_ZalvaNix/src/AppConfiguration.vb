@@ -333,7 +333,7 @@ Public Class AppConfiguration
             _dbProviderId = value
             ' Only the OleDb and Sql providers count as set for IsValid.
             Select Case DbProviderId
-                Case EDbProviderId.OleDbProviderId, EDbProviderId.SqlProviderId
+                Case EDbProviderId.MicrosoftAccess, EDbProviderId.MicrosoftSqlServer
                     IsPropertyInitialized(PropertyEnum.DbProviderId) = True
                 Case Else
                     IsPropertyInitialized(PropertyEnum.DbProviderId) = False
@@ -425,7 +425,7 @@ Public Class AppConfiguration
         End Get
         Private Set(value As String)
             _zenvoRioVersion = value
-            IsPropertyInitialized(PropertyEnum.ZenvoRioVersion) = (Version.Trim.Length > 0)
+            IsPropertyInitialized(PropertyEnum.ZenvoRioVersion) = (ZenvoRioVersion.Trim.Length > 0)
         End Set
     End Property
 
@@ -514,9 +514,9 @@ Public Class AppConfiguration
     Public Overrides ReadOnly Property ConnectionString(typeId As DbConfiguration.EDbTypeId) As String
         Get
             Select Case typeId
-                Case EDbTypeId.HistoryId
+                Case EDbTypeId.HistoryDb
                     Return HistoryConnectionString
-                Case EDbTypeId.PrimaryId
+                Case EDbTypeId.PrimaryDb
                     Return PrimaryConnectionString
                 Case Else
                     Throw New ArgumentOutOfRangeException("typeId", typeId, "undefined enumeration value")

@@ -263,7 +263,8 @@ Partial Public Class Application
     ''' Receive notification of a connection failure from a Sem
     ''' (where the Sem has not loaded data successfully.
     ''' </summary>
-    Public Sub NotifyConnectionFailure()
+    Public Sub NotifyConnectionFailure() _
+    Implements DebugCallbackClientInterface.NotifyConnectionFailure
         ' Ignored unless the application's main window is a MainWindow, for example when only
         ' the error window was shown.
         Dim wndMain As MainWindow = TryCast(MainWindow, MainWindow)

@@ -11,34 +11,6 @@ Imports SfMdi703DbRules
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents cmdErrorDetails As System.Windows.Controls.Button
-
-    Friend WithEvents HistoryListView As System.Windows.Controls.ListView
-
-    Friend WithEvents ItemDataTextBox As System.Windows.Controls.TextBox
-
-    Friend WithEvents ItemDataPicklistComboBox As System.Windows.Controls.ComboBox
-
-    Friend WithEvents SessionValueTreeView As System.Windows.Controls.TreeView
-
-    Friend WithEvents StateValueTreeView As System.Windows.Controls.TreeView
-
-    Friend WithEvents SessionValueWarningTextBlock As System.Windows.Controls.TextBlock
-
-    Friend WithEvents ValueDataLabel As System.Windows.Controls.Label
-
-    Friend WithEvents ValueDataTextBox As System.Windows.Controls.TextBox
-
-    Friend WithEvents ValueDataFormatLabel As System.Windows.Controls.Label
-
-    Friend WithEvents ValueDataPicklistComboBox As System.Windows.Controls.ComboBox
-
-    Friend WithEvents ResultText As System.Windows.Controls.TextBox
-
-    Friend WithEvents SubmitButton As System.Windows.Controls.Button
-
-    Friend WithEvents FilteredSessionsListView As System.Windows.Controls.ListView
-
 #Region "Private constant data members"
     Private _selectedIdentifier As Dictionary(Of String, Object)
     Private _selectedIdentifierByTypeId() As Object
@@ -56,30 +28,13 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' History rows kept per list; see UpdateHistory.
     ''' </summary>
-    Private Const conHistorySize As Long = 10
+    Private Const conHistorySize As Integer = 10
     ''' <summary>
     ''' True only when the current proposal is expected to cause a session exception.
     ''' </summary>
     Private IsEnabledWarnOnSubmit As Boolean
     Private IsCalculatedFilteredSessionsMarginSize As Boolean
 #End Region
-
-    ''' <summary>
-    ''' Set SelectedIdentifier(key) if and only if identifier defined by key is fully defined.
-    ''' </summary>
-    Private WriteOnly Property SelectedIdentifier(ByVal di As MachineEvent.DataItem) As Object
-        Set(ByVal value As Object)
-            If Not di Is Nothing Then
-                If di.RequiresIdentifier Then
-                    ' The type-id slot is shared by every data item with the same identifier type,
-                    ' while _selectedIdentifier is kept per data item key. Data items that do not
-                    ' require an identifier store nothing.
-                    SelectedIdentifierByTypeId(di.IdentifierObjectTypeId) = value
-                    _selectedIdentifier(di.Key) = value
-                End If
-            End If
-        End Set
-    End Property
 
     ''' <summary>
     ''' Indexed by the enum's integer value, so the array must have a slot for every defined
@@ -209,7 +164,7 @@ Partial Public Class MainWindow
                 Select Case phvlbi.ValueRoleId
                     ' After Closed, a Mark or Close warns; an Open is the expected next step and
                     ' does not warn.
-                    Case EMEvValueRoleId.Closed
+                    Case EMEvValueRoleId.SessionClose
                         Select Case ProposedSession.Role
                             Case MachineEvent.SessionValue.RoleEnum.Mark, MachineEvent.SessionValue.RoleEnum.Close
                                 WarningVisibility = Visibility.Visible
@@ -218,7 +173,7 @@ Partial Public Class MainWindow
                         End Select
                     ' After Open or Mark, a second Open warns. A Mark or Close continues the
                     ' session normally.
-                    Case EMEvValueRoleId.Open, EMEvValueRoleId.Mark
+                    Case EMEvValueRoleId.SessionOpen, EMEvValueRoleId.SessionMark
                         If ProposedSession.Role = MachineEvent.SessionValue.RoleEnum.Open Then
                             WarningVisibility = Visibility.Visible
                             WarningMsg = "You have already Opened a session. Creating another Open event will create an exception."
@@ -258,6 +213,9 @@ Partial Public Class MainWindow
         End Get
         Set(ByVal value As MachineEvent.ValueBase)
             _currentValue = value
+            ' The chosen value is what the command text and the profile read.
+            EventData.SessionValue = TryCast(value, MachineEvent.SessionValue)
+            EventData.StateValue = TryCast(value, MachineEvent.StateValue)
         End Set
     End Property
 

@@ -30,6 +30,32 @@ Imports ZalvaNix.MachineEvent
 Partial Public Class MainWindow
     Inherits Window
 
+#Region " Constructor "
+
+    ''' <summary>
+    ''' The window's state exists before InitializeComponent, so handlers fired while the controls
+    ''' are built find it.
+    ''' </summary>
+    Public Sub New()
+        _selectedIdentifier = New Dictionary(Of String, Object)
+        ReDim _selectedIdentifierByTypeId([Enum].GetValues(GetType(IdentifierObjectInterface.TypeIdEnum)).Cast(Of Integer).Max)
+        _currentValueData = New Dictionary(Of String, String)
+        _eventData = New MachineEvent.EventData
+        _HistoryListViewDataDictionary = New Dictionary(Of String, HistoryListViewData)
+
+        InitializeComponent()
+    End Sub
+
+    ''' <summary>
+    ''' Restores the user's last machine tool, data item and entries from the profile.
+    ''' </summary>
+    Private Sub MainWindow_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
+        EventData.RecoverFromProfile()
+        Me.UpdateAfterSelectionChanged(MachineEvent.EventData.SaveRuleEnum.Machine)
+    End Sub
+
+#End Region
+
 
 #Region " Properties Private "
 
@@ -68,7 +94,7 @@ Partial Public Class MainWindow
                 End If
             End If
             Select Case v.DataTypeId
-                Case ValueBase.ValueDataTypeIdEnum.IntegerType
+                Case ValueBase.ValueDataTypeIdEnum.IntegerValue
                     Dim I As Integer = Nothing
                     ' TryParse with default styles allows surrounding blanks and a sign but no
                     ' separators, so "42" gives 42 and "1,000" fails.
@@ -77,7 +103,7 @@ Partial Public Class MainWindow
                         Return True
                     End If
                     Return False
-                Case ValueBase.ValueDataTypeIdEnum.DecimalType
+                Case ValueBase.ValueDataTypeIdEnum.FloatValue
                     Dim D As Double = Nothing
                     ' Parses with the current culture, so the decimal separator follows the user's
                     ' regional settings.
@@ -93,6 +119,19 @@ Partial Public Class MainWindow
                     Return EventData.ValueData.ToString.Length > 0
             End Select
 
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' A data item is needed, and for Session and State items a chosen value whose data is valid
+    ''' (IsValidValueData, which writes EventData.ValueData).
+    ''' </summary>
+    Private ReadOnly Property IsValidForSubmit() As Boolean
+        Get
+            Dim di As MachineEvent.DataItem = EventData.DataItem
+            If di Is Nothing Then Return False
+            If di.ValueTypeId = MdiValue.ValueTypeIdEnum.Generic Then Return True
+            Return Me.IsValidValueData(If(CType(EventData.SessionValue, ValueBase), EventData.StateValue))
         End Get
     End Property
 
@@ -119,6 +158,49 @@ Partial Public Class MainWindow
         Me.UpdateCreateTab()
         Me.UpdateEditTab()
         ResetSizeRules()
+    End Sub
+
+    ''' <summary>
+    ''' The common end of the start and of the machine tool and data item selections: the
+    ''' selection is saved, the history list set up for it and both tabs rebuilt.
+    ''' </summary>
+    Private Sub UpdateAfterSelectionChanged(ByVal ruleId As MachineEvent.EventData.SaveRuleEnum)
+        EventData.SaveToProfile(ruleId)
+        Me.SetupHistoryListView()
+        Me.SelectMachineToolButton.Content = If(CObj(EventData.MachineTool), My.Resources.SelectAMachine)
+        Me.SelectDataItemButton.IsEnabled = EventData.MachineTool IsNot Nothing
+        Me.UpdateAfterMachineOrDataItemChanged()
+        Me.UpdateSubmitButton()
+    End Sub
+
+    ''' <summary>
+    ''' The history rows of the previous selection are stored before the machine tool's own last
+    ''' data item and entries are restored.
+    ''' </summary>
+    Private Sub SelectMachineToolButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        Dim w As New MachineToolSelectWindow(Me, EventData.MachineTool, GlobalData.MyData.MachineTools)
+        w.ShowDialog()
+        Me.StoreHistoryListView()
+        EventData.RecoverFromProfile(w.SelectedMachineTool)
+        ' The dialog only hides itself, so it is closed here once its choice is read.
+        w.Close()
+        Me.UpdateAfterSelectionChanged(MachineEvent.EventData.SaveRuleEnum.Machine)
+    End Sub
+
+    Private Sub SelectDataItemButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        Dim di As MachineEvent.DataItem = GlobalData.MyData.DataItems.Choose(Me, EventData.DataItem)
+        Me.StoreHistoryListView()
+        EventData.RecoverFromProfile(di)
+        Me.UpdateAfterSelectionChanged(MachineEvent.EventData.SaveRuleEnum.DataItem)
+    End Sub
+
+    ''' <summary>
+    ''' Value data and result boxes only ever grow their MinWidth; a new selection lets them shrink
+    ''' to its content again.
+    ''' </summary>
+    Private Sub ResetSizeRules()
+        Me.ValueDataTextBox.MinWidth = 0
+        Me.ResultText.MinWidth = 0
     End Sub
 
 #End Region
@@ -265,6 +347,94 @@ Partial Public Class MainWindow
 
     End Sub
 
+    ''' <summary>
+    ''' Typed or picked identifier text (IdentifierValueText, IdentifierPicklistComboBox).
+    ''' </summary>
+    Private Sub Identifier_Changed(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        EventData.IdentifierText = If(sender Is Me.IdentifierPicklistComboBox, Me.IdentifierPicklistComboBox.Text, Me.IdentifierValueText.Text)
+        Me.SelectedIdentifier(EventData.DataItem) = EventData.IdentifierText
+        Me.UpdateSubmitButton()
+    End Sub
+
+    Private Sub Identifier_LostFocus(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        EventData.SaveToProfile(MachineEvent.EventData.SaveRuleEnum.Identifier)
+    End Sub
+
+    ''' <summary>
+    ''' The identifier object (user, DNC file) is chosen through the data item's handler.
+    ''' </summary>
+    Private Sub SelectIdentifierButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        Dim di As MachineEvent.DataItem = EventData.DataItem
+        EventData.IdentifierObject = di.IdentifierHandler.Choose(Me, EventData.IdentifierObject)
+        Me.SelectedIdentifier(di) = EventData.IdentifierObject
+        Me.IdentifierValueLabel.Content = Me.SelectedIdentifier(di)
+        EventData.SaveToProfile(MachineEvent.EventData.SaveRuleEnum.Identifier)
+        Me.UpdateSubmitButton()
+    End Sub
+
+    ''' <summary>
+    ''' Typed or picked item data (ItemDataTextBox, ItemDataPicklistComboBox).
+    ''' </summary>
+    Private Sub ItemData_Changed(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        EventData.ItemData = If(sender Is Me.ItemDataPicklistComboBox, Me.ItemDataPicklistComboBox.Text, Me.SelectedItemData)
+        Me.UpdateSubmitButton()
+    End Sub
+
+    Private Sub ItemData_LostFocus(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        EventData.SaveToProfile(MachineEvent.EventData.SaveRuleEnum.ItemData)
+    End Sub
+
+    Private Sub ValueDataPicklistComboBox_Changed(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        Me.UpdateSubmitButton()
+    End Sub
+
+    ''' <summary>
+    ''' Shows the command text a submit would write, and enables Submit only when there is one and
+    ''' the entries are valid.
+    ''' </summary>
+    Private Sub UpdateSubmitButton()
+        Dim isValid As Boolean = Me.IsValidForSubmit
+        Me.ResultText.Text = EventData.ToString(MachineEvent.EventData.ToStringFormatEnum.Preview, DateTime.Now)
+        Me.SubmitButton.IsEnabled = isValid AndAlso Me.ResultText.Text.Length > 0
+    End Sub
+
+    ''' <summary>
+    ''' Writes the command text into a new file of the MdiData folder, named by the submit time and
+    ''' its sequence number, then records the history row and proposes the next value.
+    ''' </summary>
+    Private Sub SubmitButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        If Not Me.IsValidForSubmit Then Exit Sub
+        If Me.IsEnabledWarnOnSubmit AndAlso MsgBox(Me.SessionValueWarningTextBlock.Text, MsgBoxStyle.OkCancel Or MsgBoxStyle.Exclamation) <> MsgBoxResult.Ok Then Exit Sub
+
+        Dim outputTime As DateTime = DateTime.Now
+        Dim fileName As String = String.Format("{0:yyyyMMdd_HHmmss_fff}_{1}.txt", outputTime, GlobalData.MyData.NextSequenceNumber(outputTime))
+        My.Computer.FileSystem.WriteAllText(My.Computer.FileSystem.CombinePath(GlobalData.MyData.MdiDataFolderName, fileName),
+                                            EventData.ToString(MachineEvent.EventData.ToStringFormatEnum.Submit, outputTime), False)
+        Me.UpdateHistory(outputTime)
+        Me.UpdateItemDataValueData()
+    End Sub
+
+    ''' <summary>
+    ''' The history row of the event just submitted, taken from EventData.
+    ''' </summary>
+    Private Function MakeHistoryItem(ByVal outputTime As Date) As HistoryItem
+        Dim v As ValueBase = If(CType(EventData.SessionValue, ValueBase), EventData.StateValue)
+        Dim hasData As Boolean = v IsNot Nothing AndAlso v.HasData
+        Dim dnc As DncFile = TryCast(EventData.IdentifierObject, DncFile)
+        Dim roleId As MEvConstants.EMEvValueRoleId = MEvConstants.EMEvValueRoleId.Unknown
+        If EventData.SessionValue IsNot Nothing Then
+            roleId = {MEvConstants.EMEvValueRoleId.SessionOpen, MEvConstants.EMEvValueRoleId.SessionMark, MEvConstants.EMEvValueRoleId.SessionClose}(EventData.SessionValue.Role)
+        End If
+        Return New HistoryItem(If(v Is Nothing, "", v.ToString),
+                               outputTime,
+                               If(EventData.IdentifierObject Is Nothing, EventData.IdentifierText, EventData.IdentifierObject.ToString),
+                               If(dnc Is Nothing, "", dnc.Version),
+                               If(EventData.ItemData Is Nothing, "", EventData.ItemData.ToString),
+                               If(hasData, v.DataDescription, ""),
+                               If(hasData AndAlso EventData.ValueData IsNot Nothing, EventData.ValueData.ToString, ""),
+                               roleId)
+    End Function
+
 #End Region
 
 #Region " Tab: Edit Existing Records "
@@ -377,6 +547,80 @@ Partial Public Class MainWindow
             Me.EditedSessionsInFilteredTime = 0
         End If
     End Sub
+
+    ''' <summary>
+    ''' The filter start and end are picked within the recorded range; each button's tooltip names
+    ''' the value in the picker.
+    ''' </summary>
+    Private Sub SelectFilterButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        If sender Is Me.SelectFilterStartButton Then
+            Me.SelectedFilterStartDate = PickDateTimeHandler.HandleEditDateTimeClick(PickDateTimeHandler.MakeRules(sender, Me.FirstDateAndTime, Me.LastDateAndTime, Me.SelectedFilterStartDate))
+        Else
+            Me.SelectedFilterEndDate = PickDateTimeHandler.HandleEditDateTimeClick(PickDateTimeHandler.MakeRules(sender, Me.FirstDateAndTime, Me.LastDateAndTime, Me.SelectedFilterEndDate))
+        End If
+    End Sub
+
+    Private Sub ApplyFilterDateTimeButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        Me.UpdateSessionCount()
+        Me.FilteredSessionsListView.ItemsSource = MEvSessionHistoryListViewData.GetSessionItems(EventData.DataItem, EventData.MachineTool, Me.SelectedFilterStartDate, Me.SelectedFilterEndDate, MEvDataRecords.EEditedFilter.CurrentAll)
+        Me.UpdateEditSelectedSessionButton()
+    End Sub
+
+    Private Sub FilteredSessionsListView_SelectionChanged(ByVal sender As Object, ByVal e As SelectionChangedEventArgs)
+        Me.UpdateEditSelectedSessionButton()
+    End Sub
+
+    ''' <summary>
+    ''' A session is edited through its close record.
+    ''' </summary>
+    Private Sub UpdateEditSelectedSessionButton()
+        Dim item As MEvSessionHistoryItem = TryCast(Me.FilteredSessionsListView.SelectedItem, MEvSessionHistoryItem)
+        Me.EditSelectedSessionButton.IsEnabled = Me.IsValidForEdit AndAlso item IsNot Nothing AndAlso
+            item.DataRecord.Value.RoleId = MEvConstants.EMEvValueRoleId.SessionClose
+    End Sub
+
+    ''' <summary>
+    ''' The selected session gets a new start and end, picked within the recorded range. SaveChanges
+    ''' saves the close record as a new version, and its open record too when the start moved.
+    ''' </summary>
+    Private Sub EditSelectedSessionButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        Dim item As MEvSessionHistoryItem = TryCast(Me.FilteredSessionsListView.SelectedItem, MEvSessionHistoryItem)
+        Dim dr As MEvDataRecord = item.DataRecord
+        Dim startTime As DateTime = PickDateTimeHandler.HandleEditDateTimeClick(PickDateTimeHandler.MakeRules(sender, Me.FirstDateAndTime, Me.LastDateAndTime, dr.ElapsedTime.StartTime))
+        Dim endTime As DateTime = PickDateTimeHandler.HandleEditDateTimeClick(PickDateTimeHandler.MakeRules(sender, startTime, Me.LastDateAndTime, dr.DateTimeStamp))
+        If startTime <> dr.ElapsedTime.StartTime Then item.GetUpdatedValues.SetNewTimestamp(PendingChange.EChangeId.StartTime, startTime)
+        If endTime <> dr.DateTimeStamp Then item.GetUpdatedValues.SetNewTimestamp(PendingChange.EChangeId.EndTime, endTime)
+
+        Dim newEndRecord As MEvDataRecord = Nothing
+        Dim newStartRecord As MEvDataRecord = Nothing
+        If Sf703ToolsCommon.Utility.MyData.MachineEventHandler.DataRecords.SaveChanges(MEvDataRecords.EChangeType.EndRecord, item,
+                MEvDataRecords.EditingUserAndDate.Create(GlobalData.MyData.ActiveUser, DateTime.Now), newEndRecord, newStartRecord) Then
+            Me.UpdateEditTab()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Like the first and last dates, the filter dates are held as the buttons' content.
+    ''' </summary>
+    Private Property SelectedFilterStartDate As DateTime
+        Get
+            If TypeOf Me.SelectFilterStartButton.Content Is DateTime Then Return CDate(Me.SelectFilterStartButton.Content)
+            Return Me.FirstDateAndTime
+        End Get
+        Set(ByVal value As DateTime)
+            Me.SelectFilterStartButton.Content = value
+        End Set
+    End Property
+
+    Private Property SelectedFilterEndDate As DateTime
+        Get
+            If TypeOf Me.SelectFilterEndButton.Content Is DateTime Then Return CDate(Me.SelectFilterEndButton.Content)
+            Return Me.LastDateAndTime
+        End Get
+        Set(ByVal value As DateTime)
+            Me.SelectFilterEndButton.Content = value
+        End Set
+    End Property
 
     ''' <summary>
     ''' The label content is the stored value. Until it holds a DateTime, the getter returns the
@@ -763,6 +1007,7 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' Returns Nothing when the data item needs no identifier. Any exception from the keyed lookup
     ''' falls back to the default for the item's identifier type.
+    ''' Set SelectedIdentifier(key) if and only if identifier defined by key is fully defined.
     ''' </summary>
     Private Property SelectedIdentifier(ByVal [di] As MachineEvent.DataItem) As Object
         Get
@@ -779,6 +1024,24 @@ Partial Public Class MainWindow
 
         End Get
         Set(ByVal value As Object)
+            If Not di Is Nothing Then
+                If di.RequiresIdentifier Then
+                    ' The type-id slot is shared by every data item with the same identifier type,
+                    ' while _selectedIdentifier is kept per data item key. Data items that do not
+                    ' require an identifier store nothing.
+                    SelectedIdentifierByTypeId(di.IdentifierObjectTypeId) = value
+                    _selectedIdentifier(di.Key) = value
+                End If
+            End If
+        End Set
+    End Property
+
+    Private Property SelectedItemData() As String
+        Get
+            Return Me.ItemDataTextBox.Text
+        End Get
+        Set(ByVal value As String)
+            Me.ItemDataTextBox.Text = value
         End Set
     End Property
 

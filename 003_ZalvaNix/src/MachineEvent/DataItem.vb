@@ -406,10 +406,10 @@ Namespace MachineEvent
         ''' </summary>
         Private Function CreateIdentifierHandler(ByVal enmTypeId As IdentifierObjectInterface.TypeIdEnum) As IdentifierHandlerInterface
             Select Case enmTypeId
-                Case IdentifierObjectInterface.TypeIdEnum.Users
+                Case IdentifierObjectInterface.TypeIdEnum.User
                     Return GlobalData.MyData.Users
 
-                Case IdentifierObjectInterface.TypeIdEnum.DNC_Files
+                Case IdentifierObjectInterface.TypeIdEnum.DncFile
                     Return GlobalData.MyData.DncFiles
 
                 Case Else
@@ -452,8 +452,8 @@ Namespace MachineEvent
         ReadOnly Property PicklistSelectionIdentifer() As PicklistSelection
             Get
                 Select Case Me.IdentifierObjectTypeId
-                    Case IdentifierObjectInterface.TypeIdEnum.Users, _
-                         IdentifierObjectInterface.TypeIdEnum.DNC_Files
+                    Case IdentifierObjectInterface.TypeIdEnum.User, _
+                         IdentifierObjectInterface.TypeIdEnum.DncFile
                         Return Nothing
 
                     Case Else
@@ -466,7 +466,7 @@ Namespace MachineEvent
         ''' <summary>
         ''' Nothing unless HasItemData is set; otherwise the picklist is fetched once and cached.
         ''' </summary>
-        ReadOnly Property PicklistSelectionItemData() As PicklistSelection Implements Sf703ToolsCommon.IMEvDataItem.PicklistSelectionItemData
+        ReadOnly Property PicklistSelectionItemData() As PicklistSelection
             Get
                 If Me.HasItemData Then
                     If _picklistSelectionItemData Is Nothing Then _picklistSelectionItemData = PicklistSelection.GetPicklist(Me, PicklistClient.ClientTypeEnum.DataItemItemData)
@@ -504,7 +504,7 @@ Namespace MachineEvent
             Return TryCast(containers(0), ValueList)
         End Function
 
-        Public ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer
             Get
                 Return RecordId
             End Get
@@ -522,7 +522,7 @@ Namespace MachineEvent
         ''' <summary>
         ''' Returns this same instance typed as its base class, not a copy.
         ''' </summary>
-        Public Function ToMembershipMember() As ZalvaNix.Membership.Member
+        Public Function ToMembershipMember() As ZalvaNix.Membership.Member Implements PicklistClient.ToMembershipMember
             Return Me
         End Function
 

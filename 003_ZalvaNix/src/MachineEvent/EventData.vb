@@ -245,7 +245,7 @@ Public Class EventData
         If dataItem.RequiresIdentifier Then
             ' Identifier types other than these three add no field, not even a separator.
             Select Case dataItem.IdentifierObjectTypeId
-                Case IdentifierObjectInterface.TypeIdEnum.Dnc_File,
+                Case IdentifierObjectInterface.TypeIdEnum.DncFile,
                     IdentifierObjectInterface.TypeIdEnum.User
                     ' A missing identifier object still writes the separator, so the fields after
                     ' it keep their positions.
@@ -256,7 +256,7 @@ Public Class EventData
                     Else
                         oReturn.Append(common.ArgumentSeparatorEvent)
                     End If
-                Case IdentifierObjectInterface.TypeIdEnum.Text
+                Case IdentifierObjectInterface.TypeIdEnum.NumericString, IdentifierObjectInterface.TypeIdEnum.StringType
                     ' Typed text goes through ReplaceArgumentSeparators. The object identifier
                     ' above is written as returned by its ToString.
                     oReturn.AppendFormat("{0}{1}", _
@@ -288,7 +288,7 @@ Public Class EventData
             Case MdiValue.ValueTypeIdEnum.Session
                 oValue = Me.SessionValue
                 blnHasData = True
-            Case MdiValue.ValueTypeIdEnum.Status
+            Case MdiValue.ValueTypeIdEnum.State
                 oValue = Me.StateValue
                 blnHasData = True
         End Select
@@ -384,11 +384,11 @@ Public Class EventData
             Select Case di.ItemDataTypeId
                 ' CType throws InvalidCastException when ItemData cannot convert, for example
                 ' non-numeric text for Float.
-                Case DataItem.ItemDataTypeIdEnum.Float
+                Case DataItem.ItemDataTypeIdEnum.FloatValue
                     oProfile.SaveEntryDouble(strSection, _
                                              EntryName(EntryIdEnum.ItemDataFloat), _
                                              CType(Me.ItemData, Double))
-                Case DataItem.ItemDataTypeIdEnum.Integer
+                Case DataItem.ItemDataTypeIdEnum.IntegerValue
                     oProfile.SaveEntryInteger(strSection, _
                                               EntryName(EntryIdEnum.ItemDataInteger), _
                                               CType(Me.ItemData, Integer))
@@ -410,11 +410,11 @@ Public Class EventData
             If Not .RequiresIdentifier Then Exit Sub
             Dim strSection As String = Me.SectionName(SectionIdEnum.DataItem)
             Select Case di.IdentifierObjectTypeId
-                Case IdentifierObjectInterface.TypeIdEnum.Dnc_File,
+                Case IdentifierObjectInterface.TypeIdEnum.DncFile,
                     IdentifierObjectInterface.TypeIdEnum.User
                     If Not Me.IdentifierObject Is Nothing Then
                         Select Case di.IdentifierObjectTypeId
-                            Case IdentifierObjectInterface.TypeIdEnum.Dnc_File
+                            Case IdentifierObjectInterface.TypeIdEnum.DncFile
                                 Dim oDncFile As DncFile = TryCast(Me.IdentifierObject, DncFile)
                                 If Not (oDncFile Is Nothing) Then
                                     oProfile.SaveEntryInteger(strSection, _
@@ -446,7 +446,7 @@ Public Class EventData
         Select Case di.ValueTypeId
             Case MdiValue.ValueTypeIdEnum.Session
                 SaveToProfileValueObject(oProfile, Me.SessionValue)
-            Case MdiValue.ValueTypeIdEnum.Status
+            Case MdiValue.ValueTypeIdEnum.State
                 SaveToProfileValueObject(oProfile, Me.StateValue)
         End Select
     End Sub
@@ -473,16 +473,16 @@ Public Class EventData
             ' section.
             strSection = Me.SectionName(SectionIdEnum.ValueItem)
             Select Case oValue.DataTypeId
-                Case ValueBase.ValueDataTypeIdEnum.Float
+                Case ValueBase.ValueDataTypeIdEnum.FloatValue
                     oProfile.SaveEntryDouble(strSection, _
                                              EntryName(EntryIdEnum.ValueDataFloat), _
                                              CType(Me.ValueData, Double))
-                Case ValueBase.ValueDataTypeIdEnum.Integer
+                Case ValueBase.ValueDataTypeIdEnum.IntegerValue
                     oProfile.SaveEntryInteger(strSection, _
                                               EntryName(EntryIdEnum.ValueDataInteger), _
                                               CType(Me.ValueData, Integer))
                 ' Data types other than these three are not saved.
-                Case ValueBase.ValueDataTypeIdEnum.Text
+                Case ValueBase.ValueDataTypeIdEnum.TextValue
                     oProfile.SaveEntryString(strSection, _
                                              EntryName(EntryIdEnum.ValueDataText), _
                                              CType(Me.ValueData, String))
@@ -557,7 +557,7 @@ Public Class EventData
         Private Sub RecoverFromProfileValue(oProfile As SfMdi703DbRules.UserProfile, di As DataItem)
             Select Case di.ValueTypeId
                 Case MdiValue.ValueTypeIdEnum.Session, _
-                    MdiValue.ValueTypeIdEnum.Status
+                    MdiValue.ValueTypeIdEnum.State
                     Me.RecoverFromProfileValueObject(oProfile, di)
             End Select
         End Sub
@@ -577,7 +577,7 @@ Public Class EventData
             Select Case di.ValueTypeId
                 Case MdiValue.ValueTypeIdEnum.Session
                     oList = di.SessionList
-                Case MdiValue.ValueTypeIdEnum.Status
+                Case MdiValue.ValueTypeIdEnum.State
                     oList = di.StateList
                 Case Else
                     Exit Sub
@@ -597,7 +597,7 @@ Public Class EventData
             Select Case oValue.ValueTypeId
                 Case MdiValue.ValueTypeIdEnum.Session
                     Me.SessionValue = oValue
-                Case MdiValue.ValueTypeIdEnum.Status
+                Case MdiValue.ValueTypeIdEnum.State
                     Me.StateValue = oValue
             End Select
 
@@ -623,12 +623,12 @@ Public Class EventData
             ' value that was selected when saving.
             Dim strSection As String = SectionName(SectionIdEnum.ValueItem, v)
             Select Case v.DataTypeId
-                Case ValueBase.ValueDataTypeIdEnum.Float
+                Case ValueBase.ValueDataTypeIdEnum.FloatValue
                     ' Missing entries read as 0 or "". The result is boxed with the matching type.
                     Return CType(oProfile.GetEntryDouble(strSection, EntryName(EntryIdEnum.ValueDataFloat), 0), Double)
-                Case ValueBase.ValueDataTypeIdEnum.Integer
+                Case ValueBase.ValueDataTypeIdEnum.IntegerValue
                     Return CType(oProfile.GetEntryInteger(strSection, EntryName(EntryIdEnum.ValueDataInteger), 0), Integer)
-                Case ValueBase.ValueDataTypeIdEnum.Text
+                Case ValueBase.ValueDataTypeIdEnum.TextValue
                     Return CType(oProfile.GetEntryString(strSection, EntryName(EntryIdEnum.ValueDataText), ""), String)
             End Select
 
@@ -648,17 +648,17 @@ Public Class EventData
                 Dim strSection As String = Me.SectionName(SectionIdEnum.DataItem)
 
                 Select Case .ItemDataTypeId
-                    Case DataItem.ItemDataTypeIdEnum.Float
+                    Case DataItem.ItemDataTypeIdEnum.FloatValue
                         Dim rItem As Double = oProfile.GetEntryDouble(strSection, _
                                                                       EntryName(EntryIdEnum.ItemDataFloat), _
                                                                       0)
                         Me.ItemData = CType(rItem, Object)
-                    Case DataItem.ItemDataTypeIdEnum.Integer
+                    Case DataItem.ItemDataTypeIdEnum.IntegerValue
                         Dim iItem As Integer = oProfile.GetEntryInteger(strSection, _
                                                                         EntryName(EntryIdEnum.ItemDataInteger), _
                                                                         0)
                         Me.ItemData = CType(iItem, Object)
-                    Case DataItem.ItemDataTypeIdEnum.Text
+                    Case DataItem.ItemDataTypeIdEnum.TextValue
                         Me.ItemData = oProfile.GetEntryString(strSection, _
                                                               EntryName(EntryIdEnum.ItemDataText), _
                                                               "")
@@ -674,7 +674,7 @@ Public Class EventData
                     If .RequiresIdentifier Then
                         Dim strSection As String = SectionName(SectionIdEnum.DataItem)
                         Select Case .IdentifierObjectTypeId
-                            Case IdentifierObjectInterface.TypeIdEnum.Dnc_File
+                            Case IdentifierObjectInterface.TypeIdEnum.DncFile
                                 Dim iDncFileId As Integer = _
                                     oProfile.GetEntryInteger(strSection, _
                                                              EntryName(EntryIdEnum.IdentifierDncFile), _
@@ -733,7 +733,7 @@ Public Class EventData
                     Select Case Me.DataItem.ValueTypeId
                         Case MdiValue.ValueTypeIdEnum.Session
                             v = Me.SessionValue
-                        Case MdiValue.ValueTypeIdEnum.Status
+                        Case MdiValue.ValueTypeIdEnum.State
                             v = Me.StateValue
                     End Select
                 End If

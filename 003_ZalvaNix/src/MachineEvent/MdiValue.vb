@@ -1,5 +1,6 @@
 Namespace MachineEvent
-    Public Class MdiValue
+    Public MustInherit Class MdiValue
+        Inherits ZalvaNix.Membership.Member
         ''' <summary>
         ''' Generic is the enum's zero value, so an unassigned field holds it.
         ''' </summary>

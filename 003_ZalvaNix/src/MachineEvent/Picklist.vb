@@ -254,7 +254,7 @@ Public Class Picklists
         Return Picklist.Create(Id, Name)
     End Function
 
-    Public ReadOnly Property TableName() As String
+    Public ReadOnly Property TableName() As String Implements Membership.Containers.TableName
         Get
             Return _tableName
         End Get

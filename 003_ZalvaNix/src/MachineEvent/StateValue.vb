@@ -125,7 +125,7 @@ Public Class StateValues
         ' With no owner there is no list id to filter on, so nothing is loaded.
         If Owner Is Nothing Then
         Else
-            Using cnx As New OleDb.OleDbConnection(GlobalData.MyRoot.Configuration.DbConfig.ConnectionString)
+            Using cnx As New OleDb.OleDbConnection(GlobalData.MyRoot.Configuration.DbConfig.ConnectionString(Sf703ToolsCommon.DbConfiguration.EDbTypeId.PrimaryDb))
                 Try
 
                     Dim selectStringFormat As String = "SELECT * FROM [{0}] WHERE [{1}] = {2} ORDER BY {3}"
@@ -181,19 +181,19 @@ Public Class StateValues
         Return item
     End Function
 
-    Public ReadOnly Property IdFieldName() As String
+    Public ReadOnly Property IdFieldName() As String Implements Members.IdFieldName
         Get
             Return ValueBase.ColumnEnum.RecordId.ToString
         End Get
     End Property
 
-    Public Function IsValidMember(ByVal member As Object) As Boolean
+    Public Function IsValidMember(ByVal member As Object) As Boolean Implements Members.IsValidMember
         If member Is Nothing Then Return False
         If TypeOf member Is StateValue Then Return True
         Return False
     End Function
 
-    Public ReadOnly Property MemberIdFieldName() As String
+    Public ReadOnly Property MemberIdFieldName() As String Implements Members.MemberIdFieldName
         Get
             Return "StateValueId"
         End Get

@@ -78,7 +78,7 @@ Namespace Membership
             ' Cleared first, so an empty or failed query leaves the list empty rather than holding
             ' rows for an earlier load.
             Me.Clear()
-            Using MyConnection As New OleDbConnection(MyRoot.Configuration.DbConfig.ConnectionString(DbConfiguration.EDbTypeId.Mdb))
+            Using MyConnection As New OleDbConnection(MyRoot.Configuration.DbConfig.ConnectionString(DbConfiguration.EDbTypeId.PrimaryDb))
                 Try
                     ' Selects the container rows whose id appears in membership rows for this
                     ' member. Table and field names are inserted as bracketed identifiers. Only

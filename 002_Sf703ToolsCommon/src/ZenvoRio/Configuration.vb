@@ -3,7 +3,6 @@ Option Strict On
 
 Option Infer Off
 
-Imports ZalvaNix.MachineEvent
 Imports Sf703ToolsCommon
 Imports SfMdi703DbRules.DbRulesWrapper
 
@@ -165,10 +164,10 @@ Namespace ZenvoRio
 
         Public Enum ReportFilterFiscalYearStyleIdEnum
             StartWithNamedMonthFirstDayOfMonth = 0
-            StartWithNamedMonthFirstWeekContaining4Days = 1
-            StartWithNamedMonthFirstFullWeek = 2
-            EndWithNamedMonthLastWeekDay = 3
-            EndWithNamedMonthNearestWeekDay = 4
+            FiscalYearStartsWithNamedMonthFirstWeekContaining4Days = 1
+            FiscalYearStartsWithNamedMonthFirstFullWeek = 2
+            FiscalYearEndsWithNamedMonthLastFullWeek = 3
+            FiscalYearEndsWithNamedMonthNearestWeekday = 4
         End Enum
 
         Public Const ReportFilterFiscalYearStyleDefault As ReportFilterFiscalYearStyleIdEnum = ReportFilterFiscalYearStyleIdEnum.StartWithNamedMonthFirstDayOfMonth
@@ -495,7 +494,7 @@ Namespace ZenvoRio
                         Case PropertyIdEnum.AutoImportReportType
                             fieldName = "Automatic Import Report Type"
                             typeId = EDbDataTypeEnum.cciDT_AutoInc
-                            defaultValue = ZalvaNix.Crystal.PrintFileTypeConstants.crptText
+                            defaultValue = Crystal.PrintFileTypeConstants.crptText
                         Case PropertyIdEnum.AutoImportReportUseDateFmt
                             fieldName = "Automatic Import Report Use Date Format"
                             typeId = EDbDataTypeEnum.cciDT_YesNo
@@ -825,7 +824,7 @@ Namespace ZenvoRio
                         Case PropertyIdEnum.MachineEventMonitorStatusDataItemId
                             fieldName = "Machine Event Monitor Status Data Item Id"
                             typeId = EDbDataTypeEnum.cciDT_LongInt
-                            defaultValue = ZalvaNix.MachineEvent.DataItems.StandardDataItemEnum.Run
+                            defaultValue = MEvDataItems.EMEvDataItemStandard.Run
                         Case PropertyIdEnum.EMailSendAuthenticationRequired
                             fieldName = "E-Mail Send Authentication Required"
                             typeId = EDbDataTypeEnum.cciDT_YesNo
@@ -1363,6 +1362,70 @@ Namespace ZenvoRio
                     ' non-Boolean value here reads as disabled and not as the True default.
                     Return entry.ToBoolean
                 End If
+            End Get
+        End Property
+
+        Private Function NormalProperty(ByVal propertyId As PropertyIdEnum) As PropertyEntry
+            Return PropertyEntries.GetNormalEntry(propertyId)
+        End Function
+
+        ''' <summary>
+        ''' The report filter settings read by the chart time spans (modTimeSpanRelativeLimit).
+        ''' </summary>
+        Public ReadOnly Property ReportFilterStartOfDayTime As Date
+            Get
+                Return NormalProperty(PropertyIdEnum.ReportFilterStartOfDayTime).ToDateTime
+            End Get
+        End Property
+
+        Public ReadOnly Property ReportFilterFirstDayOfWeek As ReportFilterDayOfWeekIdEnum
+            Get
+                Return CType(NormalProperty(PropertyIdEnum.ReportFilterFirstDayOfWeek).ToInteger, ReportFilterDayOfWeekIdEnum)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Not stored: the day before the first day of the week, e.g. Sunday gives Saturday.
+        ''' </summary>
+        Public ReadOnly Property ReportFilterLastDayOfWeek As ReportFilterDayOfWeekIdEnum
+            Get
+                Return CType((ReportFilterFirstDayOfWeek + 6) Mod 7, ReportFilterDayOfWeekIdEnum)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Value n is the period starting in month n + 1.
+        ''' </summary>
+        Public ReadOnly Property ReportFilterFiscalYearPeriod As Integer
+            Get
+                Return NormalProperty(PropertyIdEnum.ReportFilterFiscalYearPeriod).ToInteger
+            End Get
+        End Property
+
+        Public ReadOnly Property ReportFilterFiscalYearStyle As ReportFilterFiscalYearStyleIdEnum
+            Get
+                Return CType(NormalProperty(PropertyIdEnum.ReportFilterFiscalYearStyle).ToInteger, ReportFilterFiscalYearStyleIdEnum)
+            End Get
+        End Property
+
+        Public ReadOnly Property ReportFilterFiscalQuarterMonthLengths As ReportFilterFiscalQuarterMonthLengthsIdEnum
+            Get
+                Return CType(NormalProperty(PropertyIdEnum.ReportFilterFiscalQuarterMonthLengths).ToInteger, ReportFilterFiscalQuarterMonthLengthsIdEnum)
+            End Get
+        End Property
+
+        Public ReadOnly Property ReportFilterLongFiscal4thQuarterMonthLengths As ReportFilterLongFiscal4thQuarterMonthLengthsIdEnum
+            Get
+                Return CType(NormalProperty(PropertyIdEnum.ReportFilterLongFiscal4thQuarterMonthLengths).ToInteger, ReportFilterLongFiscal4thQuarterMonthLengthsIdEnum)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The data item number the utilization chart uses when the filter names none.
+        ''' </summary>
+        Public ReadOnly Property MachineEventMonitorStatusDataItemId As Integer
+            Get
+                Return NormalProperty(PropertyIdEnum.MachineEventMonitorStatusDataItemId).ToInteger
             End Get
         End Property
 

@@ -1,0 +1,7 @@
+' Stand-in for the Crystal Reports print-file type constants (the Crystal Reports runtime is not
+' available). Only the member ZenvoRio.Configuration names as a setting default is given.
+Namespace Global.Crystal
+    Public Enum PrintFileTypeConstants
+        crptText = 2
+    End Enum
+End Namespace
