@@ -427,7 +427,7 @@ Partial Public Class MainWindow
         End If
         Return New HistoryItem(If(v Is Nothing, "", v.ToString),
                                outputTime,
-                               If(EventData.IdentifierObject Is Nothing, EventData.IdentifierText, EventData.IdentifierObject.ToString),
+                               If(EventData.IdentifierObject Is Nothing, EventData.IdentifierText, EventData.IdentifierObject.ToString(IdentifierObjectInterface.ModeIdEnum.Name)),
                                If(dnc Is Nothing, "", dnc.Version),
                                If(EventData.ItemData Is Nothing, "", EventData.ItemData.ToString),
                                If(hasData, v.DataDescription, ""),

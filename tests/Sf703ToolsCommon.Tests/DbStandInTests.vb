@@ -20,7 +20,7 @@ Public Class DbStandInTests
         OpenSample()
         Dim mts As MachineTools = MachineTools.Create()
         mts.Refresh()
-        Assert.Equal({"Mill-01", "Lathe-02", "Router-03"}, mts.Select(Function(m) m.Name).ToArray())
+        Assert.Equal({"Mill-01", "Lathe-02", "Router-03"}, mts.Cast(Of MachineTool).Select(Function(m) m.Name).ToArray())
         Assert.True(mts.ItemByKey("K:2").IsRemoteRequestCommandEnabled)
         Assert.False(mts.ItemByKey("K:1").IsRemoteRequestCommandEnabled)
     End Sub
@@ -53,10 +53,11 @@ Public Class DbStandInTests
     <Fact>
     Public Sub TypedGettersReadTheStoredForms()
         Dim records As MEvDataRecords = OpenSample()
+        ' Records come only from the database; this one just says where to look after.
         Dim rAfter As MEvDataRecord = Activator.CreateInstance(GetType(MEvDataRecord), True)
-        rAfter.ConnectionId = 1
-        rAfter.DataItemNumber = 101
-        rAfter.DateTimeStamp = #12/7/2026 9:30:00 AM#
+        GetType(MEvDataRecord).GetProperty("ConnectionId").SetValue(rAfter, 1)
+        GetType(MEvDataRecord).GetProperty("DataItemNumber").SetValue(rAfter, 101)
+        GetType(MEvDataRecord).GetProperty("DateTimeStamp").SetValue(rAfter, #12/7/2026 9:30:00 AM#)
         Dim r As MEvDataRecord = records.GetNextRecord(MEvConstants.EMEvValueRoleId.SessionClose, rAfter, Cycle())
         Assert.Equal(#12/7/2026 12:00:00 PM#, r.DateTimeStamp)
         Assert.Equal(#12/7/2026 10:00:00 AM#, r.ElapsedTime.StartTime)

@@ -66,7 +66,7 @@ Public NotInheritable Class SampleDb
     ''' The folder holding ZenvoRio.sln, found by walking up from the test assembly's folder.
     ''' </summary>
     Private Shared Function RepositoryRoot() As String
-        Dim di As DirectoryInfo = New FileInfo(GetType(SampleDb).Assembly.Location).Directory
+        Dim di As DirectoryInfo = New FileInfo(New Uri(GetType(SampleDb).Assembly.CodeBase).LocalPath).Directory
         Do Until File.Exists(Path.Combine(di.FullName, "ZenvoRio.sln"))
             di = di.Parent
         Loop

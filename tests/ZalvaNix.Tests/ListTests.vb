@@ -38,7 +38,7 @@ Public Class ListTests
     Public Sub SessionValuesAreReadInOrderWithRolesAndMatchAcrossLoads()
         Dim sl As SessionList = SessionList.Create(1, "Cycle Sessions", 1, True, False)
         sl.Values.Refresh()
-        Assert.Equal({SessionValue.RoleEnum.Open, SessionValue.RoleEnum.Mark, SessionValue.RoleEnum.Close}, sl.Values.Select(Function(v) v.Role))
+        Assert.Equal("Open,Mark,Close", String.Join(",", sl.Values.Select(Function(v) v.Role)))
         Dim kept As SessionValue = sl.Values(1)
         Dim reloaded As ValueBase = sl.ItemById(2)
         Assert.NotSame(kept, reloaded)
