@@ -6,6 +6,7 @@ Imports ZalvaNix.MachineEvent
 ''' </summary>
 Public Class User
     Implements IdentifierObjectInterface
+    Implements MEvDataRecords.IUser
 
     Private _userId As Integer = 0
     Private _userName As String = ""
@@ -15,13 +16,13 @@ Public Class User
         _userName = userName
     End Sub
 
-    Public ReadOnly Property UserId() As Integer
+    Public ReadOnly Property UserId() As Integer Implements MEvDataRecords.IUser.Id
         Get
             Return _userId
         End Get
     End Property
 
-    Public ReadOnly Property UserName() As String
+    Public ReadOnly Property UserName() As String Implements MEvDataRecords.IUser.Name
         Get
             Return _userName
         End Get

@@ -43,26 +43,12 @@ Namespace Global.System.Data.OleDb
 
         Public Function ExecuteReader() As OleDbDataReader
             Dim cmd As SqliteCommand = CreateSqliteCommand()
-            Try
-                Dim r = New OleDbDataReader(cmd, cmd.ExecuteReader())
-                IO.File.AppendAllText("/tmp/oledbscratch/sqllog.txt", "OK@@" & m_strCommandText.Replace(vbCr, "").Replace(vbLf, "\n") & vbLf)
-                Return r
-            Catch ex As Exception
-                IO.File.AppendAllText("/tmp/oledbscratch/sqllog.txt", "FAIL " & ex.Message.Replace(vbLf, " ") & "@@" & m_strCommandText.Replace(vbCr, "").Replace(vbLf, "\n") & vbLf)
-                Throw
-            End Try
+            Return New OleDbDataReader(cmd, cmd.ExecuteReader())
         End Function
 
         Public Function ExecuteNonQuery() As Integer
             Using cmd As SqliteCommand = CreateSqliteCommand()
-                Try
-                    Dim n = cmd.ExecuteNonQuery()
-                    IO.File.AppendAllText("/tmp/oledbscratch/sqllog.txt", "OK@@" & m_strCommandText.Replace(vbCr, "").Replace(vbLf, "\n") & vbLf)
-                    Return n
-                Catch ex As Exception
-                    IO.File.AppendAllText("/tmp/oledbscratch/sqllog.txt", "FAIL " & ex.Message.Replace(vbLf, " ") & "@@" & m_strCommandText.Replace(vbCr, "").Replace(vbLf, "\n") & vbLf)
-                    Throw
-                End Try
+                Return cmd.ExecuteNonQuery()
             End Using
         End Function
 
@@ -73,7 +59,6 @@ Namespace Global.System.Data.OleDb
         Friend Function CreateSqliteCommand() As SqliteCommand
             Dim cmd As SqliteCommand = m_Connection.SqliteConnection.CreateCommand()
             cmd.CommandText = TranslateSql(m_strCommandText)
-            IO.File.AppendAllText("/tmp/oledbscratch/sqllog.txt", "RUN@@" & m_strCommandText.Replace(vbCr, "").Replace(vbLf, "\n") & vbLf)
             For Each objValue As Object In m_Parameters.Values
                 Dim prm As SqliteParameter = cmd.CreateParameter()
                 prm.Value = objValue
