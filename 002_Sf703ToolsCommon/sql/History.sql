@@ -6,9 +6,10 @@
 --
 -- Column ORDER matters: the record edit code walks the columns of SELECT * in table order and
 -- derives later columns from earlier ones, so DateTimeStamp comes before DateOnly, TimeOnly,
--- ValueStatusId, ValueReason and both start times; IdleTimeStartTime before the IdleTime* spans
--- and before ElapsedTimeStartTime; ElapsedTimeStartTime before the ElapsedTime* and NextIdle*
--- columns. (This differs from the EFieldId declaration order, which has ElapsedTime* first.)
+-- ValueStatusId, ValueReason and both start times; ElapsedTimeStartTime (run start) before the
+-- ElapsedTime* spans and before IdleTimeStartTime; IdleTimeStartTime before the IdleTime* and
+-- NextIdle* columns (the EFieldId declaration order). TotalSeconds holds whole seconds,
+-- FractionOfDay the part below one day as a time, a fraction of a day (MEvDataRecord.MEvTimeSpan).
 
 -- One row per event. ConnectionId = Connections.ID (Primary), DataItemNumber =
 -- ME2DataItem.DataItemNumber. Sessions: SessionOpen (stamp = start, IdleTimeStartTime = preceding
@@ -64,14 +65,14 @@ CREATE TABLE [MachEv2] (
     [ValueDataAsInteger] INTEGER,
     [ValueDataAsFloat] DOUBLE,
     [ValueExtraData] TEXT,
-    [IdleTimeStartTime] TEXT,
-    [IdleTimeTotalSeconds] INTEGER,
-    [IdleTimeTotalDays] INTEGER,
-    [IdleTimeFractionOfDay] DOUBLE,
     [ElapsedTimeStartTime] TEXT,
     [ElapsedTimeTotalSeconds] INTEGER,
     [ElapsedTimeTotalDays] INTEGER,
     [ElapsedTimeFractionOfDay] DOUBLE,
+    [IdleTimeStartTime] TEXT,
+    [IdleTimeTotalSeconds] INTEGER,
+    [IdleTimeTotalDays] INTEGER,
+    [IdleTimeFractionOfDay] DOUBLE,
     [SerialNumber] TEXT,
     [StartSerialNumber] TEXT,
     [ItemDataStatusId] INTEGER,

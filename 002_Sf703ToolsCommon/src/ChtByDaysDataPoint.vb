@@ -701,9 +701,10 @@ Public Class ChtByDaysDataPoint
                                     , ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.UnknownBreak
                                         summaryElapsedTimeType = ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.PlannedBreak
                                 End Select
-                            ' Production replaces only UnknownBreak or NotScheduledForWork, so the
-                            ' order of records matters. Example: [Production] stays IdleOrNoData,
-                            ' while [Stopped, Production] ends as Production.
+                            ' Production replaces only UnknownBreak (the same value as IdleOrNoData)
+                            ' or NotScheduledForWork, so the order of records matters. Example:
+                            ' [Production] ends as Production, while [Information, Production]
+                            ' stays Information.
                             Case MEvConstants.EMEvUtilizationRoleId.Production
                                 Select Case summaryElapsedTimeType
                                     Case ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.UnknownBreak _

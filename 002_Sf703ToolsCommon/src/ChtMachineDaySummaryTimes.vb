@@ -73,7 +73,9 @@ Partial Public Class ChtMachineDaySummaryTimes
         InShift
         OutOfShift
         NotScheduledForWork
-        UnknownBreak
+        ' A break of no known reason is idle time: GetSummaryElapsedTimeType starts from it, so that
+        ' each role, Production too, moves the result from there.
+        UnknownBreak = IdleOrNoData
     End Enum
 
     Private _SummaryElapsedTime As New Dictionary(Of ChtMachineDaySummaryTimes.ESummaryElapsedTimeType, TimeSpan)

@@ -33,7 +33,7 @@ Partial Public Class ChtMachineDaySummaryTimes
         If machineTool IsNot Nothing Then t.SB.AppendLine(machineTool.Name)
         t.SB.AppendLine(String.Format("From {0} to {1}", Me.BeginTime, Me.EndTime))
         If Me.Shift.Enabled Then t.SB.AppendLine(Me.Shift.ToTitleText)
-        For Each enmType As ESummaryElapsedTimeType In [Enum].GetValues(GetType(ESummaryElapsedTimeType))
+        For Each enmType As ESummaryElapsedTimeType In [Enum].GetValues(GetType(ESummaryElapsedTimeType)).Cast(Of ESummaryElapsedTimeType).Distinct
             If TimeSpan.Zero < Me.SummaryElapsedTime(enmType) Then
                 t.SB.AppendLine(Me.MakeSummaryLine(enmType, Me.SummaryElapsedTime(enmType), tsTotal))
             End If

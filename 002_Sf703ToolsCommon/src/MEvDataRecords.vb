@@ -1168,10 +1168,10 @@ Public Class MEvDataRecords
                 ' the data point is actually shown in the chart
                 '
 
-                Dim datTime As Date = TimeSerial(dbydp.DisplayedDuration.Hours, dbydp.DisplayedDuration.Minutes, dbydp.DisplayedDuration.Seconds)
+                Dim datTime As Date = Date.FromOADate(dbydp.DisplayedDuration.TotalDays)
 
-                ' Only the hours, minutes and seconds of DisplayedDuration are used, so the
-                ' Days part is dropped: 1.01:30:00 plots as 01:30:00.
+                ' The whole DisplayedDuration, days included, so that a full day plots as one
+                ' day (the axis runs to 1.05 days) instead of 0.
                 Dim ipp As Integer = s.Points.AddXY(dbyd.BarIdentifier, datTime)
                 Dim dbypr As DataPoint = s.Points(ipp)
                 ' Tag and ChartingDataPoint link the chart point and the source point both
@@ -2769,9 +2769,9 @@ Public Class MEvDataRecords
             Dim MarkTimeNewValue As Boolean = False
 
             ' Derived columns use variables set by earlier columns in this loop: DateOnly and
-            ' TimeOnly use the stamp, idle spans use the stamp and start, and elapsed spans
+            ' TimeOnly use the stamp, elapsed spans use the stamp and start, and idle spans
             ' use the start. The row's column order must therefore put DateTimeStamp before
-            ' those and IdleTimeStartTime before ElapsedTimeStartTime. Otherwise the default
+            ' those and ElapsedTimeStartTime before IdleTimeStartTime. Otherwise the default
             ' Date is used.
             For iField As Integer = 0 To (oDataReader.FieldCount() - 1)
                 Dim bIsDBNull As Boolean = oDataReader.IsDBNull(iField)
@@ -2808,41 +2808,41 @@ Public Class MEvDataRecords
                             Case MEvDataRecord.EFieldId.TimeOnly
                                 strFieldNewValue = SQLTimeOnly(dtmTimeStamp)
 
-                            Case MEvDataRecord.EFieldId.IdleTimeStartTime
+                            Case MEvDataRecord.EFieldId.ElapsedTimeStartTime
                                 If Not uv.GetNewTimestamp(PendingChange.EChangeId.StartTime, dtmStartTime) Then
                                     dtmStartTime = oDataReader.GetDateTime(iField)
                                 End If
-                                ' Idle span = end stamp minus start. Example: end 10:30 and
-                                ' start 09:45 give 00:45:00, so IdleTimeTotalDays is 0.
+                                ' Run span (tsIdleTime) = end stamp minus run start. Example: end
+                                ' 10:30 and start 09:45 give 2700 s, so ElapsedTimeTotalDays is 0.
                                 tsIdleTime = dtmTimeStamp.Subtract(dtmStartTime)
                                 strFieldNewValue = SQLDateTime(dtmStartTime)
 
-                            Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay
+                            Case MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
                                 strFieldNewValue = CType(tsIdleTime.TotalSeconds, Double).ToString
 
-                            Case MEvDataRecord.EFieldId.IdleTimeTotalDays
+                            Case MEvDataRecord.EFieldId.ElapsedTimeTotalDays
                                 strFieldNewValue = CType(tsIdleTime.Days, Integer).ToString
 
-                            Case MEvDataRecord.EFieldId.IdleTimeTotalSeconds
+                            Case MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay
                                 strFieldNewValue = SQLTimeOnly(DateTime.Today.Add(tsIdleTime))
 
-                            Case MEvDataRecord.EFieldId.ElapsedTimeStartTime
+                            Case MEvDataRecord.EFieldId.IdleTimeStartTime
                                 If Not uv.GetNewTimestamp(PendingChange.EChangeId.NextIdleStart, dtmIdleTimeStartTime) Then
                                     dtmIdleTimeStartTime = oDataReader.GetDateTime(iField)
                                 End If
-                                ' Elapsed span = start minus next idle start. Example: start
-                                ' 09:45 and next idle start 09:30 give 900 s. This value also
+                                ' Idle span (tsElapsedTime) = run start minus idle start. Example:
+                                ' start 09:45 and idle start 09:30 give 900 s. This value also
                                 ' feeds the NextIdle columns through the copy helper.
                                 tsElapsedTime = dtmStartTime.Subtract(dtmIdleTimeStartTime)
                                 strFieldNewValue = SQLDateTime(dtmIdleTimeStartTime)
 
-                            Case MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay
+                            Case MEvDataRecord.EFieldId.IdleTimeTotalSeconds
                                 strFieldNewValue = CType(tsElapsedTime.TotalSeconds, Double).ToString
 
-                            Case MEvDataRecord.EFieldId.ElapsedTimeTotalDays
+                            Case MEvDataRecord.EFieldId.IdleTimeTotalDays
                                 strFieldNewValue = CType(tsElapsedTime.Days, Integer).ToString
 
-                            Case MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
+                            Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay
                                 strFieldNewValue = SQLTimeOnly(DateTime.Today.Add(tsElapsedTime))
 
                             Case MEvDataRecord.EFieldId.BadPartsThisCycle
@@ -3071,11 +3071,11 @@ Public Class MEvDataRecords
                     value = SQLQuote(oDataReader.GetString(i))
                 Case MEvDataRecord.EFieldId.IdleTimeStartTime
                     value = SQLDateTime(oDataReader.GetDateTime(i))
-                Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay
+                Case MEvDataRecord.EFieldId.IdleTimeTotalSeconds
                     value = oDataReader.GetInt32(i).ToString
                 Case MEvDataRecord.EFieldId.IdleTimeTotalDays
                     value = oDataReader.GetInt32(i).ToString
-                Case MEvDataRecord.EFieldId.IdleTimeTotalSeconds
+                Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay
                     value = SQLTimeOnly(oDataReader.GetDateTime(i))
                 Case MEvDataRecord.EFieldId.SessionExplanation
                     value = SQLQuote(oDataReader.GetString(i))
@@ -3101,11 +3101,11 @@ Public Class MEvDataRecords
                     value = SQLQuote(oDataReader.GetString(i))
                 Case MEvDataRecord.EFieldId.ElapsedTimeStartTime
                     value = SQLDateTime(oDataReader.GetDateTime(i))
-                Case MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay
+                Case MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
                     value = oDataReader.GetInt32(i).ToString
                 Case MEvDataRecord.EFieldId.ElapsedTimeTotalDays
                     value = oDataReader.GetInt32(i).ToString
-                Case MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
+                Case MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay
                     value = SQLTimeOnly(oDataReader.GetDateTime(i))
                 Case MEvDataRecord.EFieldId.VarEventTimeStamp
                     value = SQLDateTime(oDataReader.GetDateTime(i))
@@ -3347,10 +3347,10 @@ Public Class MEvDataRecords
 
         If uv.HasChange(PendingChange.EChangeId.NextIdleStart) Then
             Select Case enmField
-                Case MEvDataRecord.EFieldId.ElapsedTimeStartTime _
-                    , MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay _
-                    , MEvDataRecord.EFieldId.ElapsedTimeTotalDays _
-                    , MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
+                Case MEvDataRecord.EFieldId.IdleTimeStartTime _
+                    , MEvDataRecord.EFieldId.IdleTimeFractionOfDay _
+                    , MEvDataRecord.EFieldId.IdleTimeTotalDays _
+                    , MEvDataRecord.EFieldId.IdleTimeTotalSeconds
 
                     Return True
 
@@ -3367,7 +3367,7 @@ Public Class MEvDataRecords
             ' MarkTime and BadParts are examined only when EndTime is unchanged.
             If uv.HasChange(PendingChange.EChangeId.MarkTime) Then
                 Select Case enmField
-                    Case MEvDataRecord.EFieldId.DateTimeStamp, MEvDataRecord.EFieldId.DateOnly, MEvDataRecord.EFieldId.TimeOnly, MEvDataRecord.EFieldId.IdleTimeStartTime, MEvDataRecord.EFieldId.IdleTimeFractionOfDay, MEvDataRecord.EFieldId.IdleTimeTotalDays, MEvDataRecord.EFieldId.IdleTimeTotalSeconds
+                    Case MEvDataRecord.EFieldId.DateTimeStamp, MEvDataRecord.EFieldId.DateOnly, MEvDataRecord.EFieldId.TimeOnly, MEvDataRecord.EFieldId.ElapsedTimeStartTime, MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay, MEvDataRecord.EFieldId.ElapsedTimeTotalDays, MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
 
                         Return True
 
@@ -3448,20 +3448,20 @@ Public Class MEvDataRecords
                                 strFieldNewValue = SQLDateOnly(dtmTimeStamp)
                             Case MEvDataRecord.EFieldId.TimeOnly
                                 strFieldNewValue = SQLTimeOnly(dtmTimeStamp)
-                            Case MEvDataRecord.EFieldId.IdleTimeStartTime
+                            Case MEvDataRecord.EFieldId.ElapsedTimeStartTime
                                 If Not uv.GetNewTimestamp(PendingChange.EChangeId.StartTime, dtmStartTime) Then
                                     dtmStartTime = oDataReader.GetDateTime(iField)
                                 End If
-                                ' Idle span = mark stamp minus start. Example: mark 11:10 and
-                                ' start 10:40 give 1800 s. DateTimeStamp must come before
-                                ' IdleTimeStartTime in the row for this to use the new stamp.
+                                ' Run span (tsIdleTime) = mark stamp minus start. Example: mark
+                                ' 11:10 and start 10:40 give 1800 s. DateTimeStamp must come before
+                                ' ElapsedTimeStartTime in the row for this to use the new stamp.
                                 tsIdleTime = dtmTimeStamp.Subtract(dtmStartTime)
                                 strFieldNewValue = SQLDateTime(dtmStartTime)
-                            Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay
+                            Case MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
                                 strFieldNewValue = CType(tsIdleTime.TotalSeconds, Double).ToString
-                            Case MEvDataRecord.EFieldId.IdleTimeTotalDays
+                            Case MEvDataRecord.EFieldId.ElapsedTimeTotalDays
                                 strFieldNewValue = CType(tsIdleTime.Days, Integer).ToString
-                            Case MEvDataRecord.EFieldId.IdleTimeTotalSeconds
+                            Case MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay
                                 strFieldNewValue = SQLTimeOnly(DateTime.Today.Add(tsIdleTime))
 
                             Case Else
@@ -3541,10 +3541,10 @@ Public Class MEvDataRecords
         ' not change.
         If uv.HasChange(PendingChange.EChangeId.StartTime) Then
             Select Case enmField
-                Case MEvDataRecord.EFieldId.IdleTimeStartTime _
-                    , MEvDataRecord.EFieldId.IdleTimeFractionOfDay _
-                    , MEvDataRecord.EFieldId.IdleTimeTotalDays _
-                    , MEvDataRecord.EFieldId.IdleTimeTotalSeconds
+                Case MEvDataRecord.EFieldId.ElapsedTimeStartTime _
+                    , MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay _
+                    , MEvDataRecord.EFieldId.ElapsedTimeTotalDays _
+                    , MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
                     Return True
             End Select
         ElseIf uv.HasChange(PendingChange.EChangeId.MarkTime) Then
@@ -3552,10 +3552,10 @@ Public Class MEvDataRecords
                 Case MEvDataRecord.EFieldId.DateTimeStamp _
                     , MEvDataRecord.EFieldId.DateOnly _
                     , MEvDataRecord.EFieldId.TimeOnly _
-                    , MEvDataRecord.EFieldId.IdleTimeStartTime _
-                    , MEvDataRecord.EFieldId.IdleTimeFractionOfDay _
-                    , MEvDataRecord.EFieldId.IdleTimeTotalDays _
-                    , MEvDataRecord.EFieldId.IdleTimeTotalSeconds
+                    , MEvDataRecord.EFieldId.ElapsedTimeStartTime _
+                    , MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay _
+                    , MEvDataRecord.EFieldId.ElapsedTimeTotalDays _
+                    , MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
 
                     Return True
 
@@ -3574,8 +3574,8 @@ Public Class MEvDataRecords
         , ByVal ud As EditingUserAndDate _
         , ByRef newQuery As String _
     ) As Boolean
-        ' Same scheme for a start record. DateTimeStamp and IdleTimeStartTime both take the
-        ' start time, and the elapsed columns take the next idle start.
+        ' Same scheme for a start record. DateTimeStamp and ElapsedTimeStartTime both take the
+        ' start time, and the idle columns take the next idle start.
         Using oDataReader As OleDbDataReader = oCommand.ExecuteReader()
             If Not (oDataReader.HasRows) Then
                 Return False
@@ -3626,11 +3626,11 @@ Public Class MEvDataRecords
                                 strFieldNewValue = SQLDateOnly(dtmStartTime)
                             Case MEvDataRecord.EFieldId.TimeOnly
                                 strFieldNewValue = SQLTimeOnly(dtmStartTime)
-                            Case MEvDataRecord.EFieldId.IdleTimeStartTime
+                            Case MEvDataRecord.EFieldId.ElapsedTimeStartTime
                                 ' Uses the start read from DateTimeStamp, so DateTimeStamp
                                 ' must come earlier in the row.
                                 strFieldNewValue = SQLDateTime(dtmStartTime)
-                            Case MEvDataRecord.EFieldId.ElapsedTimeStartTime
+                            Case MEvDataRecord.EFieldId.IdleTimeStartTime
                                 If Not uv.GetNewTimestamp(PendingChange.EChangeId.NextIdleStart, dtmNextIdleStart) Then
                                     dtmNextIdleStart = oDataReader.GetDateTime(iField)
                                 End If
@@ -3639,11 +3639,11 @@ Public Class MEvDataRecords
                                 ' helper.
                                 tsNextIdleElapsedTime = dtmStartTime.Subtract(dtmNextIdleStart)
                                 strFieldNewValue = SQLDateTime(dtmNextIdleStart)
-                            Case MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay
+                            Case MEvDataRecord.EFieldId.IdleTimeTotalSeconds
                                 strFieldNewValue = CType(tsNextIdleElapsedTime.TotalSeconds, Double).ToString
-                            Case MEvDataRecord.EFieldId.ElapsedTimeTotalDays
+                            Case MEvDataRecord.EFieldId.IdleTimeTotalDays
                                 strFieldNewValue = CType(tsNextIdleElapsedTime.Days, Integer).ToString
-                            Case MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
+                            Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay
                                 strFieldNewValue = SQLTimeOnly(DateTime.Today.Add(tsNextIdleElapsedTime))
 
                             Case MEvDataRecord.EFieldId.ValueStatusId
@@ -3754,10 +3754,10 @@ Public Class MEvDataRecords
 
         If uv.HasChange(PendingChange.EChangeId.NextIdleStart) Then
             Select Case enmField
-                Case MEvDataRecord.EFieldId.ElapsedTimeStartTime _
-                    , MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay _
-                    , MEvDataRecord.EFieldId.ElapsedTimeTotalDays _
-                    , MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
+                Case MEvDataRecord.EFieldId.IdleTimeStartTime _
+                    , MEvDataRecord.EFieldId.IdleTimeFractionOfDay _
+                    , MEvDataRecord.EFieldId.IdleTimeTotalDays _
+                    , MEvDataRecord.EFieldId.IdleTimeTotalSeconds
 
                     Return True
 

@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' The machine event hub (Utility.MyData.MachineEventHandler): data items, state lists, the
 ''' membership between them and the MachEv2 record queries, each built on first use.

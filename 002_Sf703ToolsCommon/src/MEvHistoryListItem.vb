@@ -27,28 +27,16 @@ Public Class MEvHistoryListItem
     ''' </summary>
     Public Class UpdatedValues
         Private m_Timestamps As New Dictionary(Of PendingChange.EChangeId, Date)
-        Private m_blnHasBadParts As Boolean = False
-        Private m_intBadPartsThisCycle As Integer = 0
-        Private m_intBadPartsNominalSeconds As Integer = 0
 
         Public Sub SetNewTimestamp(ByVal enmChangeId As PendingChange.EChangeId, ByVal dtmValue As Date)
             m_Timestamps(enmChangeId) = dtmValue
         End Sub
 
-        Public Sub SetNewBadParts(ByVal intBadPartsThisCycle As Integer, ByVal intBadPartsNominalSeconds As Integer)
-            m_intBadPartsThisCycle = intBadPartsThisCycle
-            m_intBadPartsNominalSeconds = intBadPartsNominalSeconds
-            m_blnHasBadParts = True
-        End Sub
-
         Public Function HasChanges() As Boolean
-            Return m_blnHasBadParts OrElse m_Timestamps.Count > 0
+            Return m_Timestamps.Count > 0
         End Function
 
         Public Function HasChange(ByVal enmChangeId As PendingChange.EChangeId) As Boolean
-            If enmChangeId = PendingChange.EChangeId.BadParts Then
-                Return m_blnHasBadParts
-            End If
             Return m_Timestamps.ContainsKey(enmChangeId)
         End Function
 
@@ -58,14 +46,15 @@ Public Class MEvHistoryListItem
             Return True
         End Function
 
+        ''' <summary>
+        ''' No caller sets new bad parts, so the stored values are always kept.
+        ''' </summary>
         Public Function GetNewBadPartsThisCycle(ByRef intValue As Integer) As Boolean
-            If m_blnHasBadParts Then intValue = m_intBadPartsThisCycle
-            Return m_blnHasBadParts
+            Return False
         End Function
 
         Public Function GetNewBadPartsNominalSeconds(ByRef intValue As Integer) As Boolean
-            If m_blnHasBadParts Then intValue = m_intBadPartsNominalSeconds
-            Return m_blnHasBadParts
+            Return False
         End Function
     End Class
 

@@ -430,8 +430,9 @@ Public Class MEvSessionDataPoints
             c = lstActive(0).Category
             If 1 < lstActive.Count AndAlso oCombined IsNot Nothing Then c = oCombined
           ElseIf 0 < lstIdle.Count Then
+            ' An idle piece holds no record: the record's utilization role is that of its session,
+            ' and GetSummaryElapsedTimeType would type the idle time by it.
             c = lstIdle(0).Category
-            lstActive = lstIdle
           End If
           If lstBase IsNot Nothing AndAlso c Is oCategory AndAlso (lstActive.SequenceEqual(lstBase) OrElse _
              (lstActive.Count = 1 AndAlso lstBase.Count = 1 AndAlso lstBase(0).TryConsolidate(lstActive(0)))) Then

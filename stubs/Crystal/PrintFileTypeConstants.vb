@@ -1,4 +1,4 @@
-' Stand-in for the Crystal Reports print-file type constants (the Crystal Reports runtime is not
+' Stand-in for the report library's print-file type constants (the report runtime is not
 ' available). Only the member ZenvoRio.Configuration names as a setting default is given.
 Namespace Global.Crystal
     Public Enum PrintFileTypeConstants

@@ -15,25 +15,19 @@ Public Class DbRulesWrapper
         LoginFailure
     End Enum
 
-    ' Nothing names the members of the three mode enums; these are the stand-in's own. A
-    ' configuration value that is no member (by name, case ignored, or by number) parses as the
-    ' first member.
+    ' Nothing names the members of the three mode enums, and the stand-in opens no connection, so
+    ' each has only its default. A configuration value that is no member (by name, case ignored,
+    ' or by number) parses as that default.
     Public Enum ClientDbConnectionModeIdEnum
         [Default]
-        Persistent
-        OnDemand
     End Enum
 
     Public Enum ClientTestDbConnectionModeIdEnum
         [Default]
-        LiveDatabase
-        TestDatabase
     End Enum
 
     Public Enum ClientDbLogCallstackModeIdEnum
         None
-        OnFailure
-        Always
     End Enum
 
     Public Enum EMessageLevel

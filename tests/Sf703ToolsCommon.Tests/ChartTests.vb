@@ -121,7 +121,8 @@ Public Class ChartTests
         Assert.Equal("07:00:00 [Idle]|02:30:00 [Cycle]|00:30:00 [Idle]|02:00:00 [Cycle]|01:00:00 [Idle]|02:45:00 [Cycle]|08:15:00 [Idle]", Bar(c, 0))
         Assert.Equal("08:00:00 [Idle]|03:00:00 [Cycle]|13:00:00 [No Data]", Bar(c, 5))
         Assert.Equal("No Data,Idle,Cycle", Legend(c))
-        Assert.Equal("From 12/07/2026 00:00:00 to 12/14/2026 00:00:00" & vbLf & "Idle/No Data: 7.00:00:00 (100%)" & vbLf, rtb.Text.Replace(vbCr, ""))
+        Assert.Equal(1.0, c.Series(0).Points(6).YValues(0))
+        Assert.Equal("From 12/07/2026 00:00:00 to 12/14/2026 00:00:00" & vbLf & "Production: 1.15:25:00 (23.462%)" & vbLf & "Idle/No Data: 5.08:35:00 (76.538%)" & vbLf, rtb.Text.Replace(vbCr, ""))
 
         c = NewChart()
         Open(ChartParameters.EChartType.Machine7Day, Filter("K:1", "K:2"))
@@ -138,13 +139,13 @@ Public Class ChartTests
         Dim rtb As New RichTextBox
         Open(ChartParameters.EChartType.Machine1DaySummary, Filter("K:1,K:2", "K:1", span))
         ByDays(ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By1DaySummaryNMachines, c, rtb)
-        Assert.Equal({"Mill-01" & vbLf & "00:00:00 (0.0%)", "Lathe-02" & vbLf & "00:00:00 (0.0%)"}, c.Series(0).Points.Select(Function(p) p.AxisLabel.Replace(vbCr, "")))
+        Assert.Equal({"Mill-01" & vbLf & "07:15:00 (43.284%)", "Lathe-02" & vbLf & "09:00:00 (60.0%)"}, c.Series(0).Points.Select(Function(p) p.AxisLabel.Replace(vbCr, "")))
         Assert.Equal("06:30:00 [Idle]|04:30:00 [Cycle]|01:00:00 [Idle]|04:30:00 [Cycle]|07:30:00 [Idle]", Bar(c, 1))
 
         c = NewChart()
         Open(ChartParameters.EChartType.Machine1DayDetails, Filter("K:1", "K:1", span))
         ByDays(ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By1DayDetailsOneMachine, c, rtb)
-        Assert.Equal({"Mill-01" & vbLf & "00:00:00 (0.0%)", "Cycle" & vbLf & "07:15:00 (30.208%)"}, c.Series(0).Points.Select(Function(p) p.AxisLabel.Replace(vbCr, "")))
+        Assert.Equal({"Mill-01" & vbLf & "07:15:00 (43.284%)", "Cycle" & vbLf & "07:15:00 (30.208%)"}, c.Series(0).Points.Select(Function(p) p.AxisLabel.Replace(vbCr, "")))
         Assert.Equal(Bar(c, 0), Bar(c, 1))
         Assert.StartsWith("Mill-01" & vbLf & "From 12/08/2026 00:00:00 to 12/09/2026 00:00:00", rtb.Text.Replace(vbCr, ""))
     End Sub
@@ -191,7 +192,7 @@ Public Class ChartTests
         Dim rtb As New RichTextBox
         ByDays(ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By7DaysOneMachine, c, rtb)
         Assert.Equal("01:00:00 [Idle]|02:30:00 [Cycle]|00:30:00 [Idle]|02:00:00 [Cycle]|01:00:00 [Idle]|01:00:00 [Cycle]|00:00:00 [Idle]", Bar(c, 0))
-        Assert.Contains("Shift: 06:00:00 to 14:00:00" & vbLf & "Idle/No Data: 2.08:00:00 (100%)" & vbLf & "Time in Shift: 2.08:00:00" & vbLf & "Time out of Shift: 4.16:00:00", rtb.Text.Replace(vbCr, ""))
+        Assert.Contains("Shift: 06:00:00 to 14:00:00" & vbLf & "Production: 1.06:40:00 (54.762%)" & vbLf & "Idle/No Data: 1.01:20:00 (45.238%)" & vbLf & "Time in Shift: 2.08:00:00" & vbLf & "Time out of Shift: 4.16:00:00", rtb.Text.Replace(vbCr, ""))
         Assert.Equal("00:49:40 [No Transfer]|00:02:20 [Download This Memory]|07:08:00 [No Transfer]", Bar(FileTransfers(DncFileHistoryRecords.EFileTransferReportTypes.Download), 0))
         ' Each machine's utilization adds up to seven shifts of 8 hours.
         c = Utilization(Nothing)

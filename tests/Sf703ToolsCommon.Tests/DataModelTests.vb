@@ -35,25 +35,6 @@ Public Class DataModelTests
     End Function
 
     <Fact>
-    Public Sub ListMachineToolsSelectsByKeyInListOrder()
-        OpenSample()
-        Dim lst As List(Of MachineTool) = Utility.MyData.MachineTools.GetSelection(New List(Of String) From {"K:3", "K:9", "K:1"})
-        Assert.Equal({"Router-03", "Mill-01"}, lst.Select(Function(m) m.Name).ToArray())
-    End Sub
-
-    ''' <summary>
-    ''' What ZalvaNix builds a machine event command from (EventData.ToString).
-    ''' </summary>
-    <Fact>
-    Public Sub RemoteRequestCommandsOfAMachine()
-        OpenSample()
-        Dim rrc As RemoteRequestCommands = Utility.MyData.MachineTools.ItemById(2).RemoteRequestCommands
-        rrc.Refresh()
-        Assert.Equal("MEV", rrc.ById(RemoteRequestCommand.CommandIdEnum.MachineEvent).CommandText)
-        Assert.Equal("a b c d ", rrc.CommandCommon.ReplaceArgumentSeparators("a;b,c(d)"))
-    End Sub
-
-    <Fact>
     Public Sub LoadDataItemsWithTheirStateListAndValues()
         Dim h As MEvHandler = OpenSample()
         Dim sl As MEvStateList = Assert.IsType(Of MEvStateList)(h.DataItems.ItemByKey("K:2").Properties.ValueList)

@@ -11,10 +11,10 @@ Public Class DbStandInTests
         Return Utility.MyData.MachineEventHandler.DataRecords
     End Function
 
-    Private Shared Function Cycle() As MEvDataItem
-        Return Utility.MyData.MachineEventHandler.DataItems.ItemByDataItemNumber(101)
-    End Function
-
+    ''' <summary>
+    ''' Job 1, listing the machine tools: Connections in key order, its CCLMode read as 0/1, and a
+    ''' selection by key in list order that leaves out unknown keys.
+    ''' </summary>
     <Fact>
     Public Sub MachineToolsRefreshReadsConnectionsInKeyOrder()
         OpenSample()
@@ -23,27 +23,7 @@ Public Class DbStandInTests
         Assert.Equal({"Mill-01", "Lathe-02", "Router-03"}, mts.Cast(Of MachineTool).Select(Function(m) m.Name).ToArray())
         Assert.True(mts.ItemByKey("K:2").IsRemoteRequestCommandEnabled)
         Assert.False(mts.ItemByKey("K:1").IsRemoteRequestCommandEnabled)
-    End Sub
-
-    ''' <summary>
-    ''' SELECT TOP 1 ... ORDER BY ... DESC: the latest stamp, read from its stored text.
-    ''' </summary>
-    <Fact>
-    Public Sub SelectTopGivesTheLatestEventTime()
-        Dim records As MEvDataRecords = OpenSample()
-        Assert.Equal(#12/13/2026 9:00:00 AM#, records.GetMostRecentEventTime(Cycle(), Utility.MyData.MachineTools.ItemByKey("K:2")))
-    End Sub
-
-    ''' <summary>
-    ''' The session count query has "5AND" in it; Lathe-02's last session is still open.
-    ''' </summary>
-    <Fact>
-    Public Sub NumberGluedToAndStillCountsSessions()
-        Dim records As MEvDataRecords = OpenSample()
-        Dim r As MEvDateRange = records.GetDateRange(Cycle(), Utility.MyData.MachineTools.ItemByKey("K:2"), MEvDataRecords.EEditedFilter.CurrentAll)
-        Assert.Equal(13, r.SessionCount)
-        Assert.Equal(#12/7/2026 6:30:00 AM#, r.BeginDate)
-        Assert.Equal(#12/13/2026 9:00:00 AM#, r.EndDate)
+        Assert.Equal({"Router-03", "Mill-01"}, mts.GetSelection(New List(Of String) From {"K:3", "K:9", "K:1"}).Select(Function(m) m.Name).ToArray())
     End Sub
 
     ''' <summary>
@@ -58,7 +38,7 @@ Public Class DbStandInTests
         GetType(MEvDataRecord).GetProperty("ConnectionId").SetValue(rAfter, 1)
         GetType(MEvDataRecord).GetProperty("DataItemNumber").SetValue(rAfter, 101)
         GetType(MEvDataRecord).GetProperty("DateTimeStamp").SetValue(rAfter, #12/7/2026 9:30:00 AM#)
-        Dim r As MEvDataRecord = records.GetNextRecord(MEvConstants.EMEvValueRoleId.SessionClose, rAfter, Cycle())
+        Dim r As MEvDataRecord = records.GetNextRecord(MEvConstants.EMEvValueRoleId.SessionClose, rAfter, Utility.MyData.MachineEventHandler.DataItems.ItemByDataItemNumber(101))
         Assert.Equal(#12/7/2026 12:00:00 PM#, r.DateTimeStamp)
         Assert.Equal(#12/7/2026 10:00:00 AM#, r.ElapsedTime.StartTime)
         Assert.Equal(TimeSpan.FromMinutes(30), r.IdleTime.Span)

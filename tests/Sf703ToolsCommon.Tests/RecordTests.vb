@@ -117,6 +117,8 @@ Public Class RecordTests
         Assert.Equal(item.DataRecord.SerialNumber, drNew.SerialNumber)
         Assert.Equal(2, drNew.RecordVersion)
         Assert.NotEqual(item.DataRecord.Id, drNew.Id)
+        ' The idle before the session is kept; only the run grows by the 15 minutes.
+        Assert.Equal({item.DataRecord.IdleTime.Span, item.DataRecord.ElapsedTime.Span.Add(TimeSpan.FromMinutes(15))}, {drNew.IdleTime.Span, drNew.ElapsedTime.Span})
         Assert.Null(drNewStart)
         Dim lstCloses = Thursday(MEvDataRecords.EEditedFilter.CurrentAll).Where(Function(i) i.DataRecord.SerialNumber = drNew.SerialNumber).ToList
         Assert.Equal(drNew.Id, lstCloses.Single.DataRecord.Id)

@@ -15,14 +15,7 @@ Public Class ListTests
         Dim users As Users = New SharedData().Users
         Assert.Equal({"Anna Berg", "Operator One"}, users.Select(Function(u) u.UserName))
         Assert.Equal("Operator One", users.ById(1).ToString(IdentifierObjectInterface.ModeIdEnum.Name))
-    End Sub
-
-    ''' <summary>
-    ''' SharedData.ActiveUser catches this to report a missing active user.
-    ''' </summary>
-    <Fact>
-    Public Sub UnknownUserIdThrows()
-        Dim users As Users = New SharedData().Users
+        ' SharedData.ActiveUser catches this to report a missing active user.
         Assert.Throws(Of KeyNotFoundException)(Function() users.ById(99))
     End Sub
 

@@ -10,7 +10,7 @@ Public Class ChartWindowTests
 
     ''' <summary>
     ''' The window's load logic, run on the window that the start makes from a command file: the
-    ''' utilization chart of Mill-01 and Lathe-02, with the window as the details pane.
+    ''' utilization chart of Mill-01 and Lathe-02 (its details text is ChartTests' job).
     ''' </summary>
     <Fact>
     Public Sub CommandFileFillsTheChart()
@@ -25,8 +25,6 @@ Public Class ChartWindowTests
             Assert.Equal(SeriesChartType.StackedBar100, s.ChartType)
             Assert.Equal({"Lathe-02", "Mill-01"}, s.Points.Select(Function(p) p.AxisLabel).ToArray())
             Assert.True(s.Points.All(Function(p) p.YValues(0) > 0))
-            Assert.Equal("Summary Details", w.MyLabel.Text)
-            Assert.Contains("Machine: Lathe-02", w.MyRTB.Text)
         End Using
     End Sub
 

@@ -1,5 +1,3 @@
-Imports System.Windows
-
 Namespace MachineEvent
 
     ''' <summary>

@@ -43,7 +43,6 @@ Namespace MachineEvent
         Private _hasData As Boolean = False
         Private _dataTypeId As ValueDataTypeIdEnum = ValueDataTypeIdEnum.TextValue
         Private _dataDescription As String = ""
-        Private _isFixed As Boolean = False
         Private _dataValuePicklistSelection As PicklistSelection = Nothing
 
         Protected Sub New(ByVal recordId As Integer, ByVal listRecordId As Integer, ByVal sortPosition As Integer, ByVal description As String, ByVal rrcLabel As String, ByVal isDefault As Boolean, ByVal hasData As Boolean, ByVal dataTypeId As ValueDataTypeIdEnum, ByVal dataDescription As String, ByVal isFixed As Boolean)
@@ -56,7 +55,6 @@ Namespace MachineEvent
             _hasData = hasData
             _dataTypeId = dataTypeId
             _dataDescription = dataDescription
-            _isFixed = isFixed
         End Sub
 
         Public ReadOnly Property RecordId() As Integer
