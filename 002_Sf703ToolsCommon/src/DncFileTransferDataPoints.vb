@@ -156,18 +156,11 @@ Public Class DncFileTransferDataPoints
   ''' </summary>
   Public Shared Function Create(ByVal styleId As MEvDataPoints.StyleId, ByVal dtmUpdateTime As DateTime) As DncFileTransferDataPoints
     Dim f As ChartFilter = modUtility.Parameters.Filter
-    Dim dtmStartDate As DateTime = dtmUpdateTime
+    Dim dtmStartDate As DateTime
     Dim dtmEndDate As DateTime
     Dim m As DncFileTransferDataPoints
 
-    If f.EnabledTimeSpanStartDate Then dtmStartDate = f.TimeSpanStartDate
-    If styleId = MEvDataPoints.StyleId.OneDay Then
-      dtmStartDate = dtmStartDate.Date
-      dtmEndDate = dtmStartDate.AddDays(1)
-    Else
-      If DateAdd("d", -6, dtmUpdateTime.Date) < dtmStartDate Then dtmStartDate = DateAdd("d", -6, dtmUpdateTime.Date)
-      dtmEndDate = DateAdd("d", 7, dtmStartDate)
-    End If
+    GetWindow(styleId, dtmUpdateTime, dtmStartDate, dtmEndDate)
     m = New DncFileTransferDataPoints(dtmStartDate, dtmEndDate, f.GetShift, styleId)
     m.Categories = New Cht7DayDataCategories(Cht7DayDataCategory.EDisplayNoDataRule.EmptySpace)
     For Each enmCategory As DncFileTransferDataPoint.ESeriesCategory In [Enum].GetValues(GetType(DncFileTransferDataPoint.ESeriesCategory))
@@ -175,9 +168,7 @@ Public Class DncFileTransferDataPoints
     Next enmCategory
     m.Categories.AddCategoryOther(m.Categories.HighestNumber + 1, "No Transfer", Cht7DayDataCategory.EStandardMissingValueRule.IsStandardValue, Cht7DayDataCategory.EShowAssociatedDataRule.DoesNotShow)
 
-    modUtility.Parameters.EffectiveStartDate = m.StartDate
-    modUtility.Parameters.EffectiveEndDate = m.EndDate
-    modUtility.Parameters.EffectiveDateCalculationTime = dtmUpdateTime
+    m.PublishEffectiveDates(dtmUpdateTime)
     Return m
   End Function
 

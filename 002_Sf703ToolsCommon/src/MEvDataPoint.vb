@@ -194,4 +194,30 @@ Public MustInherit Class MEvDataPoints
         Style = enmStyleId
     End Sub
 
+    ''' <summary>
+    ''' The window of the session and file transfer charts: for OneDay the day of the filter's
+    ''' start, or of dtmUpdateTime when no start is enabled; else the seven days of
+    ''' MEvStateDataPoints.Create.
+    ''' </summary>
+    Protected Shared Sub GetWindow(ByVal enmStyleId As StyleId, ByVal dtmUpdateTime As Date, ByRef dtmStartDate As Date, ByRef dtmEndDate As Date)
+        dtmStartDate = dtmUpdateTime
+        If modUtility.Parameters.Filter.EnabledTimeSpanStartDate Then dtmStartDate = modUtility.Parameters.Filter.TimeSpanStartDate
+        If enmStyleId = StyleId.OneDay Then
+            dtmStartDate = dtmStartDate.Date
+            dtmEndDate = dtmStartDate.AddDays(1)
+        Else
+            If DateAdd("d", -6, dtmUpdateTime.Date) < dtmStartDate Then dtmStartDate = DateAdd("d", -6, dtmUpdateTime.Date)
+            dtmEndDate = DateAdd("d", 7, dtmStartDate)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Publishes this window as the report's effective span.
+    ''' </summary>
+    Protected Sub PublishEffectiveDates(ByVal dtmUpdateTime As Date)
+        modUtility.Parameters.EffectiveStartDate = StartDate
+        modUtility.Parameters.EffectiveEndDate = EndDate
+        modUtility.Parameters.EffectiveDateCalculationTime = dtmUpdateTime
+    End Sub
+
 End Class

@@ -267,19 +267,12 @@ Public Class MEvSessionDataPoints
   ''' </summary>
   Public Shared Function Create(ByVal styleId As MEvDataPoints.StyleId, ByVal dtmUpdateTime As DateTime) As MEvSessionDataPoints
     Dim f As ChartFilter = modUtility.Parameters.Filter
-    Dim dtmStartDate As DateTime = dtmUpdateTime
+    Dim dtmStartDate As DateTime
     Dim dtmEndDate As DateTime
     Dim m As MEvSessionDataPoints
     Dim lstItems As List(Of MEvDataItem) = f.GetEventDataItemList
 
-    If f.EnabledTimeSpanStartDate Then dtmStartDate = f.TimeSpanStartDate
-    If styleId = MEvDataPoints.StyleId.OneDay Then
-      dtmStartDate = dtmStartDate.Date
-      dtmEndDate = dtmStartDate.AddDays(1)
-    Else
-      If DateAdd("d", -6, dtmUpdateTime.Date) < dtmStartDate Then dtmStartDate = DateAdd("d", -6, dtmUpdateTime.Date)
-      dtmEndDate = DateAdd("d", 7, dtmStartDate)
-    End If
+    GetWindow(styleId, dtmUpdateTime, dtmStartDate, dtmEndDate)
     m = New MEvSessionDataPoints(dtmStartDate, dtmEndDate, f.GetShift, styleId)
 
     If styleId = MEvDataPoints.StyleId.Utilization Then
@@ -298,9 +291,7 @@ Public Class MEvSessionDataPoints
       End With
     End If
 
-    modUtility.Parameters.EffectiveStartDate = m.StartDate
-    modUtility.Parameters.EffectiveEndDate = m.EndDate
-    modUtility.Parameters.EffectiveDateCalculationTime = dtmUpdateTime
+    m.PublishEffectiveDates(dtmUpdateTime)
     Return m
   End Function
 
