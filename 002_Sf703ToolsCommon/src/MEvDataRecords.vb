@@ -3283,6 +3283,90 @@ Public Class MEvDataRecords
                     value = SQLQuote(ud.User.Name)
                 Case MEvDataRecord.EFieldId.EditedTimeStamp
                     value = SQLDateTime(ud.EditTimestamp)
+                ' The other columns that ReadFromDataRecord reads back keep the original's value, so
+                ' the copy reads back as the original does: GetStart and GetMarks need its ValueTypeId,
+                ' and the charts its adjusted idle and run.
+                Case MEvDataRecord.EFieldId.ValueTypeId _
+                    , MEvDataRecord.EFieldId.ValueListNumber _
+                    , MEvDataRecord.EFieldId.ValueValueId _
+                    , MEvDataRecord.EFieldId.ValueDataStatusId _
+                    , MEvDataRecord.EFieldId.ValueDataTypeId _
+                    , MEvDataRecord.EFieldId.ValueDataAsInteger _
+                    , MEvDataRecord.EFieldId.GroupNumber _
+                    , MEvDataRecord.EFieldId.WorkstationId _
+                    , MEvDataRecord.EFieldId.ProgramId _
+                    , MEvDataRecord.EFieldId.SequenceNumber _
+                    , MEvDataRecord.EFieldId.IdentifierStatusId _
+                    , MEvDataRecord.EFieldId.ItemDataStatusId _
+                    , MEvDataRecord.EFieldId.ItemDataTypeId _
+                    , MEvDataRecord.EFieldId.ItemDataAsInteger _
+                    , MEvDataRecord.EFieldId.DateTimeStampSourceId _
+                    , MEvDataRecord.EFieldId.SortPosition _
+                    , MEvDataRecord.EFieldId.IdleAdjustValue _
+                    , MEvDataRecord.EFieldId.IdleAdjustSeconds _
+                    , MEvDataRecord.EFieldId.IdleAdjustDays _
+                    , MEvDataRecord.EFieldId.RunAdjustValue _
+                    , MEvDataRecord.EFieldId.RunAdjustSeconds _
+                    , MEvDataRecord.EFieldId.RunAdjustDays _
+                    , MEvDataRecord.EFieldId.IdObjectPartsPerCycle _
+                    , MEvDataRecord.EFieldId.IdObjectNominalCycleTimeInSeconds _
+                    , MEvDataRecord.EFieldId.DataItemTypeId _
+                    , MEvDataRecord.EFieldId.ConnectionDataItemCode _
+                    , MEvDataRecord.EFieldId.TotalPartsThisCycle _
+                    , MEvDataRecord.EFieldId.BadPartsNominalSeconds _
+                    , MEvDataRecord.EFieldId.ActualEndCycleSeconds _
+                    , MEvDataRecord.EFieldId.ActualProductionSeconds _
+                    , MEvDataRecord.EFieldId.NominalProductionSeconds _
+                    , MEvDataRecord.EFieldId.InformationElapsedSeconds _
+                    , MEvDataRecord.EFieldId.ProductionElapsedSeconds _
+                    , MEvDataRecord.EFieldId.InterruptElapsedSeconds _
+                    , MEvDataRecord.EFieldId.PlannedBreakElapsedSeconds _
+                    , MEvDataRecord.EFieldId.NotScheduledElapsedSeconds _
+                    , MEvDataRecord.EFieldId.EditSourceRecordId _
+                    , MEvDataRecord.EFieldId.SuppressedByUserId
+                    value = oDataReader.GetInt32(i).ToString
+                Case MEvDataRecord.EFieldId.ConnectionName _
+                    , MEvDataRecord.EFieldId.GroupName _
+                    , MEvDataRecord.EFieldId.WorkstationName _
+                    , MEvDataRecord.EFieldId.ProgramName _
+                    , MEvDataRecord.EFieldId.RawData _
+                    , MEvDataRecord.EFieldId.IdentifierName _
+                    , MEvDataRecord.EFieldId.IdentifierValue _
+                    , MEvDataRecord.EFieldId.IdentifierObjectType _
+                    , MEvDataRecord.EFieldId.IdentifierObjectId _
+                    , MEvDataRecord.EFieldId.IdentifierObjectVersion _
+                    , MEvDataRecord.EFieldId.IdentifierStatusDescription _
+                    , MEvDataRecord.EFieldId.ValueListName _
+                    , MEvDataRecord.EFieldId.ValueValueLabel _
+                    , MEvDataRecord.EFieldId.ValueDescription _
+                    , MEvDataRecord.EFieldId.ValueValueUniqueId _
+                    , MEvDataRecord.EFieldId.ValueStatusDescription _
+                    , MEvDataRecord.EFieldId.ValueDataStatusDescription _
+                    , MEvDataRecord.EFieldId.ValueDataDescription _
+                    , MEvDataRecord.EFieldId.ValueDataTypeName _
+                    , MEvDataRecord.EFieldId.ValueDataAsText _
+                    , MEvDataRecord.EFieldId.ValueExtraData _
+                    , MEvDataRecord.EFieldId.ItemDataStatusDescription _
+                    , MEvDataRecord.EFieldId.ItemDataDescription _
+                    , MEvDataRecord.EFieldId.ItemDataTypeName _
+                    , MEvDataRecord.EFieldId.ItemDataAsText _
+                    , MEvDataRecord.EFieldId.DateTimeStampSourceDescription _
+                    , MEvDataRecord.EFieldId.EditStatusDescription _
+                    , MEvDataRecord.EFieldId.SuppressedByUserName
+                    value = SQLQuote(oDataReader.GetString(i))
+                Case MEvDataRecord.EFieldId.ValueDataAsFloat _
+                    , MEvDataRecord.EFieldId.ItemDataAsFloat
+                    value = oDataReader.GetDouble(i).ToString
+                Case MEvDataRecord.EFieldId.ProgramStartTime _
+                    , MEvDataRecord.EFieldId.RecordDateTimeStamp _
+                    , MEvDataRecord.EFieldId.IdleAdjustDayFraction _
+                    , MEvDataRecord.EFieldId.RunAdjustDayFraction _
+                    , MEvDataRecord.EFieldId.EditedDate _
+                    , MEvDataRecord.EFieldId.SuppressedDate
+                    value = SQLDateTime(oDataReader.GetDateTime(i))
+                Case MEvDataRecord.EFieldId.IdleIsAdjusted _
+                    , MEvDataRecord.EFieldId.RunIsAdjusted
+                    value = SQLBoolean(oDataReader.GetBoolean(i))
                 ' These are left out of the copy. MarkRecordAsReplaced writes them onto the
                 ' replaced original instead.
                 Case MEvDataRecord.EFieldId.UserId _
@@ -3291,7 +3375,8 @@ Public Class MEvDataRecords
                     Return False
                 Case MEvDataRecord.EFieldId.Undefined
                     Return False
-                ' Any field not listed here is left out of the copy.
+                ' Any other field, one that the record reader does not read back, is left out of
+                ' the copy.
                 Case Else
                     Return False
             End Select

@@ -125,6 +125,27 @@ Public Class RecordTests
         Assert.Equal(2, Records.GetDateRange(m_Item, m_Mill, MEvDataRecords.EEditedFilter.EditedOnly).SessionCount)
     End Sub
 
+    ''' <summary>
+    ''' An edited copy keeps the original's value type, so the session can be edited again:
+    ''' Thursday's first session (07:00 to 09:30) gets the end 09:45, then the start 07:15.
+    ''' </summary>
+    <Fact>
+    Public Sub EditedSessionCanBeEditedAgain()
+        OpenSample()
+        Dim ud As MEvDataRecords.EditingUserAndDate = MEvDataRecords.EditingUserAndDate.Create(New TestUser, #12/11/2026 8:00:00 AM#)
+        Dim item As MEvSessionHistoryItem = Thursday(MEvDataRecords.EEditedFilter.CurrentAll)(1)
+        item.GetUpdatedValues().SetNewTimestamp(PendingChange.EChangeId.EndTime, #12/10/2026 9:45:00 AM#)
+        Assert.True(Records.SaveChanges(MEvDataRecords.EChangeType.EndRecord, item, ud, Nothing, Nothing))
+
+        item = Thursday(MEvDataRecords.EEditedFilter.CurrentAll)(1)
+        item.GetUpdatedValues().SetNewTimestamp(PendingChange.EChangeId.StartTime, #12/10/2026 7:15:00 AM#)
+        Assert.True(Records.SaveChanges(MEvDataRecords.EChangeType.EndRecord, item, ud, Nothing, Nothing))
+
+        Dim items As List(Of MEvSessionHistoryItem) = Thursday(MEvDataRecords.EEditedFilter.CurrentAll)
+        Assert.Equal({#12/10/2026 7:15:00 AM#, #12/10/2026 7:15:00 AM#, #12/10/2026 9:45:00 AM#},
+                     {items(0).DataRecord.DateTimeStamp, items(1).DataRecord.ElapsedTime.StartTime, items(1).DataRecord.DateTimeStamp})
+    End Sub
+
     <Fact>
     Public Sub SaveChangesWithoutChangesWritesNothing()
         OpenSample()
