@@ -388,8 +388,11 @@ Partial Public Class MainWindow
                     If IsDisplayEvent Then
                         Dim ValueIsDefined As Boolean = False
 
+                        ' The values are loaded here, since the create tab that also loads them is
+                        ' rebuilt only after the history list is set up.
                         Select Case EventData.DataItem.ValueTypeId
                             Case MachineEvent.MdiValue.ValueTypeIdEnum.Session
+                                EventData.DataItem.SessionList.Values.Refresh()
                                 For Each v As MachineEvent.SessionValue In EventData.DataItem.SessionList.Values
                                     If v.HasData Then
                                         ValueIsDefined = True
@@ -397,6 +400,7 @@ Partial Public Class MainWindow
                                     End If
                                 Next
                             Case MachineEvent.MdiValue.ValueTypeIdEnum.State
+                                EventData.DataItem.StateList.Values.Refresh()
                                 For Each v As MachineEvent.StateValue In EventData.DataItem.StateList.Values
                                     If v.HasData Then
                                         ValueIsDefined = True

@@ -235,8 +235,9 @@ Partial Public Class MainWindow
         NeedIdentifierValue = (di IsNot Nothing AndAlso di.RequiresIdentifier)
         UseIdentifierTextBox = False
         If NeedIdentifierValue Then
-            ' For NumericString and StringType identifiers the flag leads to the read-only label
-            ' being shown, with both the text box and the combo hidden.
+            ' NumericString and StringType identifiers are typed into the text box or the picklist
+            ' combo. The object types (User, DncFile) are shown in the read-only label, which the
+            ' select-identifier button fills.
             Select Case di.IdentifierObjectTypeId
                 Case IdentifierObjectInterface.TypeIdEnum.NumericString, IdentifierObjectInterface.TypeIdEnum.StringType
                     UseIdentifierTextBox = True
@@ -266,7 +267,7 @@ Partial Public Class MainWindow
 
         If NeedIdentifierValue Then
 
-            If UseIdentifierTextBox Then
+            If Not UseIdentifierTextBox Then
 
                 Me.SelectedIdentifier(di) = EventData.IdentifierObject
                 Me.IdentifierValueLabel.Content = Me.SelectedIdentifier(di)
