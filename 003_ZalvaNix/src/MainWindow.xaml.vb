@@ -44,6 +44,8 @@ Partial Public Class MainWindow
         _HistoryListViewDataDictionary = New Dictionary(Of String, HistoryListViewData)
 
         InitializeComponent()
+        Me.DateTimeRuleComboBox.ItemsSource = DateTimeRules.Items
+        Me.DateTimeRuleComboBox.SelectedIndex = DateTimeRule.RuleId.Current
     End Sub
 
     ''' <summary>
@@ -401,17 +403,22 @@ Partial Public Class MainWindow
 
     ''' <summary>
     ''' Writes the command text into a new file of the MdiData folder, named by the submit time and
-    ''' its sequence number, then records the history row and proposes the next value.
+    ''' its sequence number, then records the history row and proposes the next value. The event
+    ''' carries the submit time, or under Specified Time a picked time no later than it.
     ''' </summary>
     Private Sub SubmitButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         If Not Me.IsValidForSubmit Then Exit Sub
         If Me.IsEnabledWarnOnSubmit AndAlso MsgBox(Me.SessionValueWarningTextBlock.Text, MsgBoxStyle.OkCancel Or MsgBoxStyle.Exclamation) <> MsgBoxResult.Ok Then Exit Sub
 
         Dim outputTime As DateTime = DateTime.Now
+        Dim eventTime As DateTime = outputTime
+        If CType(Me.DateTimeRuleComboBox.SelectedItem, DateTimeRule).Id = DateTimeRule.RuleId.Specified Then
+            eventTime = PickDateTimeHandler.HandleEditDateTimeClick(PickDateTimeHandler.MakeRules(Me.DateTimeRuleComboBox, DateTime.MinValue, outputTime, outputTime))
+        End If
         Dim fileName As String = String.Format("{0:yyyyMMdd_HHmmss_fff}_{1}.txt", outputTime, GlobalData.MyData.NextSequenceNumber(outputTime))
         My.Computer.FileSystem.WriteAllText(My.Computer.FileSystem.CombinePath(GlobalData.MyData.MdiDataFolderName, fileName),
-                                            EventData.ToString(MachineEvent.EventData.ToStringFormatEnum.Submit, outputTime), False)
-        Me.UpdateHistory(outputTime)
+                                            EventData.ToString(MachineEvent.EventData.ToStringFormatEnum.Submit, eventTime), False)
+        Me.UpdateHistory(eventTime)
         Me.UpdateItemDataValueData()
     End Sub
 
