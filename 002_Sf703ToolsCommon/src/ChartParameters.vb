@@ -698,7 +698,7 @@ Public Class ChartParameters
                                     sb.Append(": ")
 
                                     If rF.EnabledTimeSpanStartDate Then
-                                        If rF.EnabledTimeSpanEndTime Then
+                                        If rF.EnabledTimeSpanEndDate Then
                                             sb.AppendFormat("from {0} to {1}", rF.TimeSpanStartDateAndTime, rF.TimeSpanEndDateAndTime)
                                         Else
                                             sb.AppendFormat("from {0}", rF.TimeSpanStartDateAndTime)

@@ -571,6 +571,7 @@ Public Class ChtByDaysDataPoint
     ''' Splits ActualDuration into typed segments. Session spans take the overall type, and gaps
     ''' take the type of the non-consolidated records. Example: actual start 08:00, session
     ''' 08:30–09:00, part 09:15–10:00 gives other 0:30, overall 0:30, other 0:15, overall 0:45.
+    ''' The parts of a session that lie before or after the bar are left out.
     ''' </summary>
     Public Function GetSummaryElaspedTimeSegments() As ChtMachineDataSummaryTimeSegments
         Try
@@ -601,6 +602,8 @@ Public Class ChtByDaysDataPoint
 
             Dim dtmSessionStart As Date = sdp.SessionStart
             Dim dtmHeadSessionEnd As Date = sdp.HeadSessionEnd
+            ' A session that runs on past the end of the bar is cut there.
+            If dtmActualEndTime < dtmHeadSessionEnd Then dtmHeadSessionEnd = dtmActualEndTime
 
             If dtmCursorTime < dtmSessionStart Then
                 'Initial period. Use other (out of shift, not scheduled, idle) type.
@@ -608,21 +611,21 @@ Public Class ChtByDaysDataPoint
                 dtmCursorTime = dtmSessionStart
             End If
 
-            'Head segment of session.
-            timeSegments.Add(scheduledType, dtmHeadSessionEnd.Subtract(dtmSessionStart))
+            'Head segment of session, from the start of the bar when the session began before it.
+            timeSegments.Add(scheduledType, dtmHeadSessionEnd.Subtract(dtmCursorTime))
             dtmCursorTime = dtmHeadSessionEnd
 
             For Each cdp As ChtDataPoint In consolidatedPoint.ConsolidatedPoints
                 Dim sdpc As MEvSessionDataPoint = TryCast(cdp, MEvSessionDataPoint)
 
-                If sdpc IsNot Nothing Then
+                If sdpc IsNot Nothing AndAlso dtmCursorTime < dtmActualEndTime Then
                     If dtmCursorTime < sdpc.SessionStart Then
                         'gap prior to consolidated components.
                         timeSegments.Add(otherType, sdpc.SessionStart.Subtract(dtmCursorTime))
                         dtmCursorTime = sdpc.SessionStart
                     End If
 
-                    timeSegments.Add(scheduledType, sdpc.SessionEnd.Subtract(dtmCursorTime))
+                    timeSegments.Add(scheduledType, If(sdpc.SessionEnd < dtmActualEndTime, sdpc.SessionEnd, dtmActualEndTime).Subtract(dtmCursorTime))
 
                     dtmCursorTime = sdpc.SessionEnd
 

@@ -185,8 +185,8 @@ Public Class ChtMachineDayDataPoints
         Dim sb As New StringBuilder
         sb.AppendLine(Me.DataItem.ItemName)
         ' "0.0##%" multiplies by 100 and keeps one to three decimals. Example: 2 h of production
-        ' out of 8 h total shows "02:00:00 (25.0%)".
-        sb.AppendFormat("{0} ({1})", tsRoundedProduction.ToString, (tsProduction.TotalSeconds / tsTotal.TotalSeconds).ToString("0.0##%"))
+        ' out of 8 h total shows "02:00:00 (25.0%)". A bar with no total time shows 0.0%.
+        sb.AppendFormat("{0} ({1})", tsRoundedProduction.ToString, If(tsTotal > TimeSpan.Zero, tsProduction.TotalSeconds / tsTotal.TotalSeconds, 0).ToString("0.0##%"))
         Me.BarIdentifierDataItem = sb.ToString
         Return True
     End Function
@@ -236,12 +236,10 @@ Public Class ChtMachineDayDataPoints
             If typeId = ChtMachineDaySummaryTimes.ESummaryElapsedTimeType.Production Then
                 tsProduction = tsProduction.Add(dp.ActualDuration)
             End If
-            ' Unlike the data-item label, ProductionNormal is also left out of the denominator. A
-            ' ProductionNormal point can add to production without adding to the total.
+            ' As in the data-item label, InCycle and Normal points are left out of the denominator.
             Select Case dp.Category.SessionSeriesCategoryId
                 Case MEvDataPoints.ESeriesCategory.InCycle, _
-                MEvDataPoints.ESeriesCategory.Normal, _
-                MEvDataPoints.ESeriesCategory.ProductionNormal
+                MEvDataPoints.ESeriesCategory.Normal
                 Case Else
                     tsTotal = tsTotal.Add(dp.ActualDuration)
             End Select
@@ -258,7 +256,7 @@ Public Class ChtMachineDayDataPoints
             machineString = String.Format("{0} ({1})", Me.MachineTool.Name, ChtMachineDaySummaryTimes.GetSummaryElapsedTimeTypeName(dp0.GetOverallSummaryElapsedTimeType))
         End If
         sb.AppendLine(machineString)
-        sb.AppendFormat("{0} ({1})", tsRoundedProduction.ToString, (tsProduction.TotalSeconds / tsTotal.TotalSeconds).ToString("0.0##%"))
+        sb.AppendFormat("{0} ({1})", tsRoundedProduction.ToString, If(tsTotal > TimeSpan.Zero, tsProduction.TotalSeconds / tsTotal.TotalSeconds, 0).ToString("0.0##%"))
         Me.BarIdentifierMachineTool = sb.ToString
         ' Machine bars are always visible and always flagged as having both exception and normal
         ' points, whatever the data holds.
@@ -290,6 +288,7 @@ Public Class ChtMachineDayDataPoints
         If Not dp Is Nothing Then
             If Not Me.DataPoints Is Nothing Then
                 Me.DataPoints.Append(dp)
+                Me.OnListChanged()
             Else
                 Me.Append(dp)
             End If

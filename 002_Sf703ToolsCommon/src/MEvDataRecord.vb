@@ -977,7 +977,7 @@ Public Class MEvDataRecord
         Select Case Me.Value.TypeId
             Case MEvConstants.EMEvValueTypeId.Session
                 If Me.Value.RoleId = MEvConstants.EMEvValueRoleId.SessionMark Then
-                    bld.AppendFormat(Me.Value.Description & vbCrLf)
+                    bld.Append(Me.Value.Description & vbCrLf)
                     strIndent = vbTab
                     ' When the row had no time stamp, this prints the default Date value.
                     ' DateTimeStampExists tells the two cases apart.

@@ -209,6 +209,8 @@ Public Class MEvDataRecords
         ' Get data item info and records
         '
         Dim dps7Days As Cht7DayDataPointsSet = Build7DayDataPointsSetUtilizationCombined(oMachineTool, diList, oFilter, dtmUpdateTime, oShift)
+        ' No set (a data item neither session nor state): the machine gets no column.
+        If dps7Days Is Nothing Then Return Nothing
 
         '
         ' create combined record
@@ -1348,6 +1350,8 @@ Public Class MEvDataRecords
             End If
         Next
 
+        ' No machine gave a set (a data item neither session nor state): nothing to chart.
+        If dps Is Nothing Then Return Nothing
         ' Every bar is padded to the longest bar's segment count. Example: bars with 3, 5 and
         ' 2 points all end with 5.
         Dim nc As Integer = 0
@@ -1441,6 +1445,7 @@ Public Class MEvDataRecords
 
         End If
 
+        If dps Is Nothing Then Return Nothing
         Dim nc As Integer = 0
         For Each dbyd As ChtByDaysDataPoints In dps.DataPointsSet
             Dim nr As Integer = dbyd.Points.Count
@@ -2655,10 +2660,10 @@ Public Class MEvDataRecords
                             MsgBox(stxx)
                         End Try
 
-                        ' Runs on the same open connection after the INSERT. Afterwards the
-                        ' original's EditStatusId is Replaced, so only the copy matches
-                        ' Current queries.
-                        MarkRecordAsReplaced(oCnn, originalRecord, ud)
+                        ' Runs on the same open connection after a successful INSERT. Afterwards
+                        ' the original's EditStatusId is Replaced, so only the copy matches
+                        ' Current queries. A failed INSERT leaves the original current.
+                        If nInsert > 0 Then MarkRecordAsReplaced(oCnn, originalRecord, ud)
                     End If
 
                 Catch ex As Exception

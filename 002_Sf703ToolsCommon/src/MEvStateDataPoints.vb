@@ -375,6 +375,7 @@ Public Class MEvStateDataPoints
                 oDuration.Init(dtmDurationBegin, dtmDurationEnd, MyBase.Style)
                 dpEmpty = Nothing
                 bdpDuration = dp7DDP.Add(dtmUpdateTime, oDuration.DisplayedStartTime, oDuration.EndTime, oDuration.DisplayedDuration, r.Categories.StandardMissingValue, dpEmpty)
+                dtmDurationBegin = dtmDurationEnd
               End If
             Else
               MEvDP = TryCast(MEvDP.ToCategorized(MyBase.Categories), MEvStateDataPoint)

@@ -113,8 +113,8 @@ Public Class MemberItemContainers
     End Property
 
     ''' <summary>
-    ''' Loads only once per instance. An invalid instance is cleared on every call and never marked
-    ''' refreshed.
+    ''' Loads once per instance once a load has succeeded; a failed load is tried again by the
+    ''' next call. An invalid instance is cleared on every call and never marked refreshed.
     ''' </summary>
     Public Sub Refresh()
         If Me.IsRefreshed Then
@@ -122,6 +122,7 @@ Public Class MemberItemContainers
         End If
 
         Me.Clear()
+        Me.m_Dictionary.Clear()
 
         If Not Me.IsValid Then
             Return
@@ -153,18 +154,19 @@ Public Class MemberItemContainers
                                 oContainer = .ContainerById(CType(odr(0), Integer))
                                 Me.Add(oContainer)
                                 ' A repeated ContainerKey makes Dictionary.Add throw. The catch
-                                ' below then ends the read and keeps the rows loaded so far.
+                                ' below then ends the read and keeps the rows loaded so far,
+                                ' without marking the instance refreshed.
                                 Me.m_Dictionary.Add(oContainer.ContainerKey, oContainer)
                             End If
                         End While
                     End With
                 End Using
             End Using
+            ' Set only after a full load, so a failed or partial load is retried by later calls.
+            Me.IsRefreshed = True
         Catch ex As Exception
 
         End Try
-        ' Set even after an exception, so a failed or partial load is not retried by later calls.
-        Me.IsRefreshed = True
     End Sub
 
 End Class

@@ -473,28 +473,21 @@ Friend Module modTimeSpanRelativeLimit
 
    ''' <summary>
    ''' Only the ReportStartOfDay style changes the value. The configured time of day is added to
-   ''' dtmValue, which callers pass at midnight, and a day is taken off while the clock's current
-   ''' time of day is still before that time. Example: with 06:00 configured and the clock at 03:00,
-   ''' day D becomes D-1 at 06:00. Any other style returns dtmValue unchanged.
+   ''' dtmValue, which callers pass at midnight. Example: with 06:00 configured, day D becomes D at
+   ''' 06:00. Callers step back themselves when the result lies after their reference time. Any
+   ''' other style returns dtmValue unchanged.
    ''' </summary>
    Private Function StartOfDayTime(ByVal dtmValue As Date, ByVal enmStartOfDayTimeStyle As ZenvoRio.Configuration.ReportFilterStartOfDayTimeStyleIdEnum) As Date
       '*  Return the adjusted time value based on the the specified value and the configuraation
       '*  parameters of configured time of day of the Start-of-Day and Start-of-Day-Reporting.
 
-      '*  The reporting Start-of-Date is later in the day than midnight, use its time
-      '*  and go back a day if reporting time has not yet occured today.
+      '*  The reporting Start-of-Date is later in the day than midnight, use its time.
       Select Case enmStartOfDayTimeStyle
          Case ZenvoRio.Configuration.ReportFilterStartOfDayTimeStyleIdEnum.ReportStartOfDay
             '*  Update the time of day of the start of the day in the result
             '*  value.
             Dim dtmStartOfReportsDay As Date = MyData.Configuration.ReportFilterStartOfDayTime
             dtmValue += dtmStartOfReportsDay.TimeOfDay
-
-            '*  If the time is less than the start of the day reports then
-            '*  adjust back to yesterday.
-            If Now.TimeOfDay < dtmStartOfReportsDay.TimeOfDay Then
-               dtmValue = DateAdd("d", -1, dtmValue)
-            End If
          Case Else
             '*  No changes
       End Select

@@ -9,10 +9,10 @@ Imports Sf703ToolsCommon
 <Collection("Utility")>
 Public Class ChartRulesTests
 
-    Private Shared Function SevenDayChart(ByVal strMachine As String, ByVal strItem As String, Optional ByVal strMore As String = "", Optional ByVal strFolder As String = Nothing) As Chart
+    Private Shared Function SevenDayChart(ByVal strMachine As String, ByVal strItem As String, Optional ByVal strMore As String = "", Optional ByVal strFolder As String = Nothing, Optional ByVal rtb As RichTextBox = Nothing) As Chart
         Dim c As Chart = ChartTests.NewChart()
         ChartTests.Open(ChartParameters.EChartType.Machine7Day, ChartTests.Filter(strMachine, strItem, strMore), strFolder)
-        Utility.MyData.MachineEventHandler.DataRecords.BuildByDaysChartRun(New ToolStripStatusLabel, New ToolStripStatusLabel, c, SeriesChartType.StackedBar, Nothing, ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By7DaysOneMachine, ChartTests.UpdateTime, New RichTextBox, Utility.Parameters.Filter.GetShift)
+        Utility.MyData.MachineEventHandler.DataRecords.BuildByDaysChartRun(New ToolStripStatusLabel, New ToolStripStatusLabel, c, SeriesChartType.StackedBar, Nothing, ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By7DaysOneMachine, ChartTests.UpdateTime, If(rtb, New RichTextBox), Utility.Parameters.Filter.GetShift)
         Return c
     End Function
 
@@ -56,15 +56,27 @@ Public Class ChartRulesTests
         Assert.Equal("08:00:00 [No Data]|02:00:00 [Cycle+]|14:00:00 [No Data]", ChartTests.Bar(c, 1))
         Dim p As ChtByDaysDataPoint = CType(c.Series(1).Points(1).Tag, ChtByDaysDataPoint)
         Assert.Single(p.BaseDataPoints.Points.Single.ConsolidatedPoints)
+
+        ' Monday 23:00 to Tuesday 01:00 and on to 02:00: each day's bar counts only its own part.
+        strFolder = SampleDb.Create()
+        ChartTests.ExecuteHistory(strFolder, "INSERT INTO [MachEv2] ([Id], [DataItemNumber], [ConnectionId], [DateTimeStamp], [ValueTypeId], [ValueRoleId], [IdleTimeStartTime], [ElapsedTimeStartTime], [SerialNumber], [UtilizationRoleId]) VALUES " &
+                                  "(901, 101, 3, '2026-12-08 01:00:00', 1, 5, '2026-12-07 23:00:00', '2026-12-07 23:00:00', '9001', 1), " &
+                                  "(902, 101, 3, '2026-12-08 02:00:00', 1, 5, '2026-12-08 01:00:00', '2026-12-08 01:00:00', '9002', 1)")
+        Dim rtb As New RichTextBox
+        c = SevenDayChart("K:3", "K:1", "", strFolder, rtb)
+        Assert.Equal("02:00:00 [Cycle+]|22:00:00 [No Data]", ChartTests.Bar(c, 1))
+        Assert.Contains("Production: 03:00:00", rtb.Text)
     End Sub
 
     <Fact>
     Public Sub MissingDataGaps()
         Dim strFolder As String = SampleDb.Create()
         ' Without Mill-01's Monday Down state (12:00 to 13:00) that hour is missing.
-        ChartTests.ExecuteHistory(strFolder, "DELETE FROM [MachEv2] WHERE [Id] = 69")
+        ' Without Wednesday's states (80 to 87) the whole day is missing, once.
+        ChartTests.ExecuteHistory(strFolder, "DELETE FROM [MachEv2] WHERE [Id] = 69 OR [Id] BETWEEN 80 AND 87")
         Dim c As Chart = SevenDayChart("K:1", "K:2", "", strFolder)
         Assert.Equal("00:30:00 [Setup]|07:00:00 [Missing]|04:30:00 [Running]|01:00:00 [Missing]|03:00:00 [Running]|08:00:00 [Missing]", ChartTests.Bar(c, 0))
+        Assert.Equal("00:00:00 [Missing]", ChartTests.Bar(c, 2))
     End Sub
 
 End Class

@@ -57,8 +57,11 @@ Public Class ChartTests
         Public ReadOnly Property MyRTB As New RichTextBox Implements IDetailsTextPane.MyRTB
     End Class
 
-    Friend Shared Sub ExecuteHistory(ByVal strFolder As String, ByVal strSql As String)
-        Using cnn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & IO.Path.Combine(strFolder, "History.db") & ";Version=3")
+    ''' <summary>
+    ''' Runs SQL on the sample History database, or on the one strDb names.
+    ''' </summary>
+    Friend Shared Sub ExecuteHistory(ByVal strFolder As String, ByVal strSql As String, Optional ByVal strDb As String = "History")
+        Using cnn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & IO.Path.Combine(strFolder, strDb & ".db") & ";Version=3")
             cnn.Open()
             Using cmd As Mono.Data.Sqlite.SqliteCommand = cnn.CreateCommand()
                 cmd.CommandText = strSql
@@ -139,13 +142,13 @@ Public Class ChartTests
         Dim rtb As New RichTextBox
         Open(ChartParameters.EChartType.Machine1DaySummary, Filter("K:1,K:2", "K:1", span))
         ByDays(ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By1DaySummaryNMachines, c, rtb)
-        Assert.Equal({"Mill-01" & vbLf & "07:15:00 (43.284%)", "Lathe-02" & vbLf & "09:00:00 (60.0%)"}, c.Series(0).Points.Select(Function(p) p.AxisLabel.Replace(vbCr, "")))
+        Assert.Equal({"Mill-01" & vbLf & "07:15:00 (30.208%)", "Lathe-02" & vbLf & "09:00:00 (37.5%)"}, c.Series(0).Points.Select(Function(p) p.AxisLabel.Replace(vbCr, "")))
         Assert.Equal("06:30:00 [Idle]|04:30:00 [Cycle]|01:00:00 [Idle]|04:30:00 [Cycle]|07:30:00 [Idle]", Bar(c, 1))
 
         c = NewChart()
         Open(ChartParameters.EChartType.Machine1DayDetails, Filter("K:1", "K:1", span))
         ByDays(ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By1DayDetailsOneMachine, c, rtb)
-        Assert.Equal({"Mill-01" & vbLf & "07:15:00 (43.284%)", "Cycle" & vbLf & "07:15:00 (30.208%)"}, c.Series(0).Points.Select(Function(p) p.AxisLabel.Replace(vbCr, "")))
+        Assert.Equal({"Mill-01" & vbLf & "07:15:00 (30.208%)", "Cycle" & vbLf & "07:15:00 (30.208%)"}, c.Series(0).Points.Select(Function(p) p.AxisLabel.Replace(vbCr, "")))
         Assert.Equal(Bar(c, 0), Bar(c, 1))
         Assert.StartsWith("Mill-01" & vbLf & "From 12/08/2026 00:00:00 to 12/09/2026 00:00:00", rtb.Text.Replace(vbCr, ""))
     End Sub
@@ -161,6 +164,22 @@ Public Class ChartTests
         Assert.Equal({3600.0, 133200.0}, c.Series("No Data").Points.Select(Function(p) p.YValues(0)))
         Assert.Equal("Summary Details", pane.MyLabel.Text)
         Assert.Contains("Machine: Mill-01" & vbLf & "No Data: 1.13:00:00 (count = 1)" & vbLf & "Cycle: Set: 3.19:35:00 (count = 16)" & vbLf & "Cycle: Running: 1.15:25:00 (count = 17)", pane.MyRTB.Text.Replace(vbCr, ""))
+    End Sub
+
+    ''' <summary>
+    ''' A data item that is neither session nor state gives no bars and no columns: the 1-day and
+    ''' utilization runs end with no data and leave the chart empty.
+    ''' </summary>
+    <Fact>
+    Public Sub DataItemNeitherSessionNorStateGivesNoChart()
+        For Each enmType As ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId In {ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By1DaySummaryNMachines, ChtByDaysDataPointsSet.EChtByDaysDataPointsSetTypeId.By1DayDetailsOneMachine}
+            Dim c As Chart = NewChart()
+            Open(ChartParameters.EChartType.Machine1DaySummary, Filter("K:1,K:2", "K:3"))
+            ByDays(enmType, c, New RichTextBox)
+            Assert.Empty(c.Series)
+        Next
+        Open(ChartParameters.EChartType.MachineUtilization, Filter("K:1,K:2", "K:3"))
+        Assert.Empty(Utilization(Nothing).Series)
     End Sub
 
     <Fact>

@@ -29,8 +29,8 @@ Public Class DataModelTests
         End Property
     End Class
 
-    Private Shared Function OpenSample() As MEvHandler
-        Utility.Parameters = ChartParameters.Parse(SampleDb.WriteCommandFile(SampleDb.Create(), ChartParameters.EChartType.Machine7Day, Nothing))
+    Private Shared Function OpenSample(Optional ByVal strFolder As String = Nothing) As MEvHandler
+        Utility.Parameters = ChartParameters.Parse(SampleDb.WriteCommandFile(If(strFolder, SampleDb.Create()), ChartParameters.EChartType.Machine7Day, Nothing))
         Return Utility.MyData.MachineEventHandler
     End Function
 
@@ -48,8 +48,14 @@ Public Class DataModelTests
 
     <Fact>
     Public Sub MembershipFindsContainersOfItsOwnItemTypeOnly()
-        Dim h As MEvHandler = OpenSample()
+        Dim strFolder As String = SampleDb.Create()
+        Dim h As MEvHandler = OpenSample(strFolder)
         Dim c As MemberItemContainers = h.StateListDataItem(MEvDataItem.Create(2))
+        ' A load that fails (the membership table is gone) is tried again by the next call.
+        ChartTests.ExecuteHistory(strFolder, "ALTER TABLE [ME2StateListME2DataItem] RENAME TO [Away]", "Primary")
+        c.Refresh()
+        Assert.Empty(c)
+        ChartTests.ExecuteHistory(strFolder, "ALTER TABLE [Away] RENAME TO [ME2StateListME2DataItem]", "Primary")
         c.Refresh()
         Assert.Equal(1, Assert.Single(c).ContainerId)
         c = h.StateListDataItem(MEvDataItem.Create(1))

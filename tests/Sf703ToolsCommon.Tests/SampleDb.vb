@@ -13,7 +13,8 @@ Imports Sf703ToolsCommon
 Public NotInheritable Class SampleDb
 
     ''' <summary>
-    ''' Makes a new temp folder holding Primary.db and History.db and returns the folder.
+    ''' Makes a new temp folder holding Primary.db and History.db and returns the folder. Beside the
+    ''' sample content, Primary.db holds Counter (K:3), a data item neither session nor state.
     ''' </summary>
     Public Shared Function Create() As String
         Dim strFolder As String = Path.Combine(Path.GetTempPath(), "zr-sample-" & Guid.NewGuid().ToString("N"))
@@ -29,6 +30,12 @@ Public NotInheritable Class SampleDb
                         cmd.ExecuteNonQuery()
                     End Using
                 Next
+                If strDb = "Primary" Then
+                    Using cmd As SqliteCommand = cnn.CreateCommand()
+                        cmd.CommandText = "INSERT INTO [ME2DataItem] ([RecordId], [DataItemName], [DataItemNumber], [ValueTypeId]) VALUES (3, 'Counter', 103, 0)"
+                        cmd.ExecuteNonQuery()
+                    End Using
+                End If
             End Using
         Next
         Return strFolder

@@ -449,7 +449,7 @@ Namespace ZenvoRio
                         Case PropertyIdEnum.DbVersion
                             fieldName = "DNC Database Version"
                             typeId = EDbDataTypeEnum.cciDT_ReasonableString
-                            defaultValue = Nothing
+                            defaultValue = ""
                         Case PropertyIdEnum.HistoryEnabled
                             fieldName = "Activity Logging Enabled"
                             typeId = EDbDataTypeEnum.cciDT_YesNo
@@ -477,7 +477,7 @@ Namespace ZenvoRio
                         Case PropertyIdEnum.AutoImportReportFile
                             fieldName = "Automatic Import Report File"
                             typeId = EDbDataTypeEnum.cciDT_ReasonableString
-                            defaultValue = Nothing
+                            defaultValue = ""
                         Case PropertyIdEnum.AutoImportReportIncremental
                             fieldName = "Automatic Import Report Incremental"
                             typeId = EDbDataTypeEnum.cciDT_YesNo
@@ -531,11 +531,11 @@ Namespace ZenvoRio
                         Case PropertyIdEnum.EMailRemoteServiceName
                             fieldName = "E-Mail Remote Service Name"
                             typeId = EDbDataTypeEnum.cciDT_ReasonableString
-                            defaultValue = Nothing
+                            defaultValue = ""
                         Case PropertyIdEnum.EMailLocalPickupDirectory
                             fieldName = "E-Mail Local Pickup Directory"
                             typeId = EDbDataTypeEnum.cciDT_ReasonableString
-                            defaultValue = Nothing
+                            defaultValue = ""
                         Case PropertyIdEnum.EMailRemoteServiceTimeout
                             fieldName = "E-Mail Remote Service Timeout"
                             typeId = EDbDataTypeEnum.cciDT_LongInt
@@ -547,7 +547,7 @@ Namespace ZenvoRio
                         Case PropertyIdEnum.EMailDefaultSender
                             fieldName = "E-Mail Default Sender"
                             typeId = EDbDataTypeEnum.cciDT_ReasonableString
-                            defaultValue = Nothing
+                            defaultValue = ""
                         Case PropertyIdEnum.DncFileForceNamesToUpperCase
                             fieldName = "DncFile Force Names To Upper Case"
                             typeId = EDbDataTypeEnum.cciDT_YesNo
@@ -586,15 +586,19 @@ Namespace ZenvoRio
                             defaultValue = False
                         Case PropertyIdEnum.DncFileImportManualTruncateExtension
                             fieldName = "DncFile Import Manual Truncates Extension"
+                            typeId = EDbDataTypeEnum.cciDT_YesNo
                             defaultValue = False
                         Case PropertyIdEnum.DncFileImportManualGenerateName
                             fieldName = "DncFile Import Manual Generates Name"
+                            typeId = EDbDataTypeEnum.cciDT_YesNo
                             defaultValue = False
                         Case PropertyIdEnum.DocumentImportManualTruncateExtension
                             fieldName = "Document Import Manual Truncates Extension"
+                            typeId = EDbDataTypeEnum.cciDT_YesNo
                             defaultValue = False
                         Case PropertyIdEnum.DocumentImportManualGenerateName
                             fieldName = "Document Import Manual Generates Name"
+                            typeId = EDbDataTypeEnum.cciDT_YesNo
                             defaultValue = False
                         Case PropertyIdEnum.DncFileImportUseImportObjectId
                             fieldName = "DncFile Import Uses Import Object Id"
@@ -615,7 +619,7 @@ Namespace ZenvoRio
                         Case PropertyIdEnum.DncFilePrintCustomHeaderText
                             fieldName = "DncFile Print Custom Header Text"
                             typeId = EDbDataTypeEnum.cciDT_ReasonableString
-                            defaultValue = Nothing
+                            defaultValue = ""
                         Case PropertyIdEnum.EMailSubjectHeaderOpenDelimiter
                             fieldName = "E-Mail Subject Header Open Delimiter"
                             typeId = EDbDataTypeEnum.cciDT_ReasonableString
@@ -689,19 +693,19 @@ Namespace ZenvoRio
                         Case PropertyIdEnum.DncFileFilenames
                             fieldName = "DNC File Filenames"
                             typeId = EDbDataTypeEnum.cciDT_ReasonableString
-                            defaultValue = Nothing
+                            defaultValue = ""
                         Case PropertyIdEnum.DncFileArchiveFilenames
                             fieldName = "DNC File Archive Filenames"
                             typeId = EDbDataTypeEnum.cciDT_ReasonableString
-                            defaultValue = Nothing
+                            defaultValue = ""
                         Case PropertyIdEnum.DocumentFilenames
                             fieldName = "Document Filenames"
                             typeId = EDbDataTypeEnum.cciDT_ReasonableString
-                            defaultValue = Nothing
+                            defaultValue = ""
                         Case PropertyIdEnum.DocumentArchiveFilenames
                             fieldName = "Document Archive Filenames"
                             typeId = EDbDataTypeEnum.cciDT_ReasonableString
-                            defaultValue = Nothing
+                            defaultValue = ""
                         Case PropertyIdEnum.DocumentForceNamesToUpperCase
                             fieldName = "Document Force Names To Uppercase"
                             typeId = EDbDataTypeEnum.cciDT_YesNo
@@ -836,11 +840,11 @@ Namespace ZenvoRio
                         Case PropertyIdEnum.EMailSendAuthenticationUserName
                             fieldName = "E-Mail Send Authentication User Name"
                             typeId = EDbDataTypeEnum.cciDT_ReasonableString
-                            defaultValue = Nothing
+                            defaultValue = ""
                         Case PropertyIdEnum.EMailSendAuthenticationPassword
                             fieldName = "E-Mail Send Authentication Password"
                             typeId = EDbDataTypeEnum.cciDT_ReasonableString
-                            defaultValue = Nothing
+                            defaultValue = ""
                         Case PropertyIdEnum.ReportFilterPreferredStartOfDayTimeStyle
                             fieldName = "Report Filter Preferred Start Of Day Time"
                             typeId = EDbDataTypeEnum.cciDT_LongInt
