@@ -112,6 +112,7 @@ Partial Public Class Application
         ' The wrapper must exist before the configuration is parsed, because AppConfiguration
         ' reads its connection and log modes through My.Application.DbRulesWrapper.
         InitializeDbRulesWrapper(Me)
+        Dim enmResult As EvaluateCommandLineArgumentsResultEnum = EvaluateCommandLineArgumentsResultEnum.Failure
 
         ' If a later call names no existing file, the Configuration and test mode set by an
         ' earlier call stay in place.
@@ -149,6 +150,7 @@ Partial Public Class Application
                         ' The once-a-second instance refresh starts only after a successful
                         ' setup, once the main window is shown.
                         SetupInstanceUpdateTimer()
+                        enmResult = EvaluateCommandLineArgumentsResultEnum.Success
                     Case Else
                         'most often bad (or expired) login name
                         Dim wndError As New ErrorWindow
@@ -165,6 +167,7 @@ Partial Public Class Application
         Else
             Debug.Print("Main window type = " & MainWindow.GetType().Name)
         End If
+        Return enmResult
     End Function
 
     Private Function MyRulesClientInfo() As RulesClientInfo

@@ -84,7 +84,7 @@ Partial Public Class MainWindow
             End If
             ' When a picklist is selected, the combo box wins and the text box contents are
             ' ignored.
-            Dim pl As Picklist = v.DataValuePicklistSelection.SelectedPicklist
+            Dim pl As Picklist = If(v.DataValuePicklistSelection Is Nothing, Nothing, v.DataValuePicklistSelection.SelectedPicklist)
             If pl IsNot Nothing Then
                 Dim plv As PicklistValue = TryCast(Me.ValueDataPicklistComboBox.SelectedItem, PicklistValue)
                 If plv Is Nothing Then
@@ -343,7 +343,7 @@ Partial Public Class MainWindow
                 Me.ItemDataTextBox.Visibility = Me.BooleanToVisibility(False)
                 Me.ItemDataPicklistComboBox.Visibility = Me.BooleanToVisibility(True)
                 Me.FillPicklistComboBox(pls.SelectedPicklist, Me.ItemDataPicklistComboBox)
-                Me.ItemDataPicklistComboBox.Text = ItemData.ToString
+                Me.ItemDataPicklistComboBox.Text = If(ItemData Is Nothing, "", ItemData.ToString)
 
             End If
         End If

@@ -131,14 +131,15 @@ Public Class Picklist
                                     If pv.IsValid Then
                                         Me.Add(pv)
                                         ' A duplicate RecordId makes Dictionary.Add throw
-                                        ' ArgumentException. The catch below then empties the list
-                                        ' and drops every row, not just the duplicate.
+                                        ' ArgumentException. The catch below then empties both
+                                        ' collections and drops every row, not just the duplicate.
                                         Me.ById.Add(pv.RecordId, pv)
                                     End If
                                 Next
                             Catch ex As Exception
                                 MessageBox.Show(ex.ToString)
                                 Me.Clear()
+                                Me.ById.Clear()
                             End Try
                         End Using
                     End Using
