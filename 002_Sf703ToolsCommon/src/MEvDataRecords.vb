@@ -2634,8 +2634,8 @@ Public Class MEvDataRecords
 
         ' Sequence: reload the row by Id, insert an edited copy, mark the original Replaced on
         ' the same connection, then re-read the current version by serial number. The result
-        ' is that re-read copy, or Nothing when no current row is found or an exception
-        ' reaches the outer catch.
+        ' is that re-read copy, or Nothing when the INSERT fails, when no current row is found
+        ' or when an exception reaches the outer catch.
         Try
             Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
                 Dim strInsert As String
@@ -2658,12 +2658,14 @@ Public Class MEvDataRecords
                             Dim stxx As String = ex.Message & vbCrLf & vbCrLf & strInsert
                             Debug.Print(stxx)
                             MsgBox(stxx)
+                            ' The original stays current, and no copy is returned.
+                            Return Nothing
                         End Try
 
-                        ' Runs on the same open connection after a successful INSERT. Afterwards
-                        ' the original's EditStatusId is Replaced, so only the copy matches
-                        ' Current queries. A failed INSERT leaves the original current.
-                        If nInsert > 0 Then MarkRecordAsReplaced(oCnn, originalRecord, ud)
+                        ' Runs on the same open connection after the INSERT. Afterwards the
+                        ' original's EditStatusId is Replaced, so only the copy matches
+                        ' Current queries.
+                        MarkRecordAsReplaced(oCnn, originalRecord, ud)
                     End If
 
                 Catch ex As Exception
