@@ -97,6 +97,10 @@ Public Class RecordTests
         Dim strText As String = drClose.FormatForDisplay(ChtDataRecord.EFormat.CurrentData, ChtDataRecord.FormatContext.Create(ChtDataRecord.FormatContext.ContextTypeId.Singleton))
         Assert.Contains("Mark 1: ", strText)
         Assert.Contains("Time: " & #12/10/2026 11:00:00 AM#.ToString(), strText)
+
+        ' A value's data prints the field of its own data type.
+        Dim v As New MEvDataRecord.MEvDataRecordValue With {.DataTypeId = MEvConstants.EMEvValueDataTypeId.Integer, .DataAsInteger = 42, .DataAsFloat = 0.5}
+        Assert.Equal("42", v.DataValueToString)
     End Sub
 
     ''' <summary>
