@@ -60,7 +60,7 @@ Public Class ChartFilter
     End Function
 
     ''' <summary>
-    ''' Keys are resolved when the items are asked for, through the data of modUtility.MyData,
+    ''' Keys are resolved when the items are asked for, through the data of Utility.MyData,
     ''' which reads the primary database of the parameters being parsed.
     ''' </summary>
     Public Shared Function FromXmlElement(ByVal strPrimaryConnectionString As String, ByVal eFilter As XElement) As ChartFilter
@@ -71,29 +71,29 @@ Public Class ChartFilter
         For Each z In eFilter.Elements
             Select Case z.Name.LocalName
                 Case m_strcMachineSelection
-                    f.EnabledMachineSelection = modUtility.GetAttributeEnabled(z)
+                    f.EnabledMachineSelection = Utility.GetAttributeEnabled(z)
                     For Each e In z.Elements(m_strcMachine)
                         f.m_lstMachineKeys.Add(AttributeValue(e, m_strcKey))
                     Next e
                 Case m_strcEventDataItem
-                    f.EnabledEventDataItem = modUtility.GetAttributeEnabled(z)
+                    f.EnabledEventDataItem = Utility.GetAttributeEnabled(z)
                     For Each e In z.Elements(m_strcDataItem)
                         f.m_lstDataItemKeys.Add(AttributeValue(e, m_strcKey))
                     Next e
                 Case m_strcEventIdentifier
-                    f.EnabledEventIdentifier = modUtility.GetAttributeEnabled(z)
+                    f.EnabledEventIdentifier = Utility.GetAttributeEnabled(z)
                     f.EventIdentifierValue = AttributeValue(z, m_strcValue)
                 Case m_strcTimeSpan
                     f.TimeSpanSpecification = ChartFilterTimeSpan.FromXmlElement(z)
                 Case m_strcTimeShift
-                    f.TimeShiftSpansMidnight = modUtility.GetAttributeBoolean(z, m_strcSpansMidnight)
+                    f.TimeShiftSpansMidnight = Utility.GetAttributeBoolean(z, m_strcSpansMidnight)
                     For Each e In z.Elements
                         Select Case e.Name.LocalName
                             Case m_strcStart
-                                f.EnabledTimeShiftStart = modUtility.GetAttributeEnabled(e)
+                                f.EnabledTimeShiftStart = Utility.GetAttributeEnabled(e)
                                 If f.EnabledTimeShiftStart Then f.TimeShiftStart = Date.Parse(e.Value, CultureInfo.InvariantCulture)
                             Case m_strcEnd
-                                f.EnabledTimeShiftEnd = modUtility.GetAttributeEnabled(e)
+                                f.EnabledTimeShiftEnd = Utility.GetAttributeEnabled(e)
                                 If f.EnabledTimeShiftEnd Then f.TimeShiftEnd = Date.Parse(e.Value, CultureInfo.InvariantCulture)
                         End Select
                     Next e
@@ -205,7 +205,7 @@ Public Class ChartFilter
     ''' </summary>
     Public Function GetEventDataItemObject() As MEvDataItem
         If m_lstDataItemKeys.Count = 0 Then Return Nothing
-        Return modUtility.MyData.MachineEventHandler.DataItems.ItemByKey(m_lstDataItemKeys(0))
+        Return Utility.MyData.MachineEventHandler.DataItems.ItemByKey(m_lstDataItemKeys(0))
     End Function
 
     ''' <summary>
@@ -215,7 +215,7 @@ Public Class ChartFilter
         Dim lst As New List(Of MEvDataItem)
         Dim di As MEvDataItem
         For Each strKey As String In m_lstDataItemKeys
-            di = modUtility.MyData.MachineEventHandler.DataItems.ItemByKey(strKey)
+            di = Utility.MyData.MachineEventHandler.DataItems.ItemByKey(strKey)
             If di IsNot Nothing Then lst.Add(di)
         Next strKey
         Return lst

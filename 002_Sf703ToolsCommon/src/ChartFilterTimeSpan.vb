@@ -85,16 +85,16 @@ Public Class ChartFilterTimeSpan
         For Each z In eTimeSpan.Elements
             Select Case z.Name.LocalName
                 Case m_strcStartDate
-                    r.EnabledTimeSpanStartDate = modUtility.GetAttributeEnabled(z)
+                    r.EnabledTimeSpanStartDate = Utility.GetAttributeEnabled(z)
                     r.TimeSpanStartDate = ParseDate(z, r.EnabledTimeSpanStartDate)
                 Case m_strcStartTime
-                    r.EnabledTimeSpanStartTime = modUtility.GetAttributeEnabled(z)
+                    r.EnabledTimeSpanStartTime = Utility.GetAttributeEnabled(z)
                     r.TimeSpanStartTime = ParseDate(z, r.EnabledTimeSpanStartTime)
                 Case m_strcEndDate
-                    r.EnabledTimeSpanEndDate = modUtility.GetAttributeEnabled(z)
+                    r.EnabledTimeSpanEndDate = Utility.GetAttributeEnabled(z)
                     r.TimeSpanEndDate = ParseDate(z, r.EnabledTimeSpanEndDate)
                 Case m_strcEndTime
-                    r.EnabledTimeSpanEndTime = modUtility.GetAttributeEnabled(z)
+                    r.EnabledTimeSpanEndTime = Utility.GetAttributeEnabled(z)
                     r.TimeSpanEndTime = ParseDate(z, r.EnabledTimeSpanEndTime)
             End Select
         Next z

@@ -157,7 +157,7 @@ Public Class ChartParameters
 
                 Case ChartParameters.m_strcFilterString
                     ' Assigned before the filter is parsed; keep this order.
-                    modUtility.Parameters = p
+                    Utility.Parameters = p
                     If Not ChartParameters.ParseFilter(p, z) Then
                         Return False
                     End If
@@ -185,7 +185,7 @@ Public Class ChartParameters
             Return False
         End If
 
-        p.UseFilter = modUtility.GetAttributeBoolean(eThis, ChartParameters.m_strcUseFilterString)
+        p.UseFilter = Utility.GetAttributeBoolean(eThis, ChartParameters.m_strcUseFilterString)
 
         If p.UseFilter Then
             For Each z In eThis.Elements

@@ -555,7 +555,7 @@ Public Class Cht7DayDataPointsSet
         Me.DataClass = enmDataClass
 
         ' Special_1Day splits the day into 24 hourly segments, each its own series.
-        Select Case modUtility.Parameters.Filter.DisplayMode
+        Select Case Utility.Parameters.Filter.DisplayMode
             Case ChartFilter.EDisplayMode.Special_1Day
                 NumberOfDaySegments = m_intcHoursPerDay
                 NumberOfSeries = NumberOfDaySegments
@@ -596,10 +596,10 @@ Public Class Cht7DayDataPointsSet
                 ' which only reaches the base class. Create returns Nothing for a range it
                 ' rejects, and that Nothing is still added, so entries in DataPointsSet can be
                 ' Nothing.
-                Me.DataPointsSet.Add(Cht7DayDataPoints.Create(DataClass, intTotalIndex, dtmSegmentBegin, dtmSegmentEnd, modUtility.Parameters.Filter.GetShift))
+                Me.DataPointsSet.Add(Cht7DayDataPoints.Create(DataClass, intTotalIndex, dtmSegmentBegin, dtmSegmentEnd, Utility.Parameters.Filter.GetShift))
             Next
         Else
-            Me.DataPointsSet.Add(Cht7DayDataPoints.Create(DataClass, 0, dtmStart, dtmEnd, modUtility.Parameters.Filter.GetShift))
+            Me.DataPointsSet.Add(Cht7DayDataPoints.Create(DataClass, 0, dtmStart, dtmEnd, Utility.Parameters.Filter.GetShift))
         End If
     End Sub
 

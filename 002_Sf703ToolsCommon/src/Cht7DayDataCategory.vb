@@ -77,8 +77,8 @@ Public Class Cht7DayDataCategory
             Dim oShift As MEvShift = Nothing
             m_dtmDisplayedStartTime = dtmBegin
             m_dtmEndTime = dtmEnd
-            If modUtility.Parameters IsNot Nothing AndAlso modUtility.Parameters.Filter IsNot Nothing Then
-                oShift = modUtility.Parameters.Filter.GetShift
+            If Utility.Parameters IsNot Nothing AndAlso Utility.Parameters.Filter IsNot Nothing Then
+                oShift = Utility.Parameters.Filter.GetShift
             End If
             If oShift Is Nothing OrElse Not oShift.Enabled Then
                 m_tsDisplayedDuration = dtmEnd.Subtract(dtmBegin)

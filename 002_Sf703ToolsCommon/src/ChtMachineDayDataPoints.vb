@@ -252,7 +252,7 @@ Public Class ChtMachineDayDataPoints
         Dim machineString As String = Me.MachineTool.Name
         ' The status suffix is added only when the range reaches today and there is at least one
         ' point. It shows the summary type of the last point iterated.
-        If modUtility.Parameters.EffectiveEndDate >= Date.Today AndAlso Not dp0 Is Nothing Then
+        If Utility.Parameters.EffectiveEndDate >= Date.Today AndAlso Not dp0 Is Nothing Then
             machineString = String.Format("{0} ({1})", Me.MachineTool.Name, ChtMachineDaySummaryTimes.GetSummaryElapsedTimeTypeName(dp0.GetOverallSummaryElapsedTimeType))
         End If
         sb.AppendLine(machineString)

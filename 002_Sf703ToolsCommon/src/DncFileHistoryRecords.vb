@@ -66,7 +66,7 @@ Public Class DncFileHistoryRecords
         scbX = Nothing
 
         'x axis point is time of day
-        If modUtility.Parameters.Filter.DisplayMode = ChartFilter.EDisplayMode.Special_1Day Then
+        If Utility.Parameters.Filter.DisplayMode = ChartFilter.EDisplayMode.Special_1Day Then
             Dim oAxis As Axis
             oAxis = oChartArea.AxisX
             With oAxis
@@ -93,7 +93,7 @@ Public Class DncFileHistoryRecords
             .LabelStyle.Format = "HH:mm:ss"
             .ScaleView.Zoomable = True
             .ScrollBar.IsPositionedInside = False
-            If modUtility.Parameters.Filter.DisplayMode = ChartFilter.EDisplayMode.Special_1Day Then
+            If Utility.Parameters.Filter.DisplayMode = ChartFilter.EDisplayMode.Special_1Day Then
                 .IntervalType = DateTimeIntervalType.Minutes
             Else
                 .IntervalType = DateTimeIntervalType.Hours
@@ -104,7 +104,7 @@ Public Class DncFileHistoryRecords
             .ScaleView.SmallScrollSize = 1
             .ScaleView.SmallScrollSizeType = DateTimeIntervalType.Minutes
 
-            If modUtility.Parameters.Filter.DisplayMode = ChartFilter.EDisplayMode.Special_1Day Then
+            If Utility.Parameters.Filter.DisplayMode = ChartFilter.EDisplayMode.Special_1Day Then
                 ' Y values are durations plotted as fractions of a day. So 0.04375 is 63 minutes
                 ' (0.04375 × 1440) and 1.05 is 25.2 hours (1.05 × 24).
                 .Maximum = 0.04375
@@ -243,7 +243,7 @@ Public Class DncFileHistoryRecords
         Dim mt As MachineTool
         mt = Nothing
         ' Refreshed first so that ItemByKey sees the current machine list.
-        modUtility.MyData.MachineTools.Refresh()
+        Utility.MyData.MachineTools.Refresh()
         Dim bTooMuch As Boolean
         Dim gdp As DncFileTransferDataPoints
         Dim cdps As Cht7DayDataPointsSet
@@ -253,7 +253,7 @@ Public Class DncFileHistoryRecords
         Dim tdp As ChtByDaysDataPoints
 
         Dim strMachineSelection As List(Of String)
-        strMachineSelection = modUtility.Parameters.Filter.MachineSelectionObjectKeyList
+        strMachineSelection = Utility.Parameters.Filter.MachineSelectionObjectKeyList
         ' An empty selection stops here with a message and returns Nothing.
         If strMachineSelection.Count = 0 Then
             sb.AppendLine("You did not specify a machine tool connection. Displaying this chart requires specifying a machine tool connection.")
@@ -262,7 +262,7 @@ Public Class DncFileHistoryRecords
             Return Nothing
         End If
         ' Only the first selected machine is charted; any further keys are ignored.
-        mt = modUtility.MyData.MachineTools.ItemByKey(strMachineSelection(0))
+        mt = Utility.MyData.MachineTools.ItemByKey(strMachineSelection(0))
         If mt Is Nothing Then
             sb.AppendLine("The Machine Tool Connection that you specified when you requested this chart is not defined in the ZenvoRio database.")
             sb.AppendLine()
@@ -272,10 +272,10 @@ Public Class DncFileHistoryRecords
             Return Nothing
         End If
         strMachineSelection = Nothing
-        If modUtility.Parameters.Filter.DisplayMode = ChartFilter.EDisplayMode.Normal_7Day Then
+        If Utility.Parameters.Filter.DisplayMode = ChartFilter.EDisplayMode.Normal_7Day Then
             gdp = BuildFileTransfersGetDataPoints(enmContent, mt, itemStatus, _
                    styleId, dtmUpdateTime, _
-                   modUtility.Parameters.Filter.GetShift)
+                   Utility.Parameters.Filter.GetShift)
             bTooMuch = False
             If gdp Is Nothing Then
                 'cannot even build list so exit
@@ -323,17 +323,17 @@ Public Class DncFileHistoryRecords
                 If bTooMuch Then
                     ' This uses the window's StartDate, not the crowded day. The 1-day block below
                     ' runs only if this call leaves DisplayMode at Special_1Day.
-                    modUtility.Parameters.Filter.UseSpecial1Day(gdp.StartDate)
+                    Utility.Parameters.Filter.UseSpecial1Day(gdp.StartDate)
                 Else
                     Return cdps
                 End If
             End If
         End If
 
-        If modUtility.Parameters.Filter.DisplayMode = ChartFilter.EDisplayMode.Special_1Day Then
+        If Utility.Parameters.Filter.DisplayMode = ChartFilter.EDisplayMode.Special_1Day Then
             ddp = BuildFileTransferGetDataPointSpecial(enmContent, mt, itemStatus, _
                         dtmUpdateTime, _
-                        modUtility.Parameters.Filter.GetShift)
+                        Utility.Parameters.Filter.GetShift)
             If Not ddp Is Nothing Then
                 tdps = ddp.Make7DayDataPointsSet(dtmUpdateTime)
                 If Not tdps Is Nothing Then
@@ -392,27 +392,27 @@ Public Class DncFileHistoryRecords
         ddps = DncFileTransferDataPoints.Create(MEvDataPoints.StyleId.OneDay, dtmUpdateTime)
         Dim strSQLStatement As String
         Dim strBaseWhereClause As String
-        strBaseWhereClause = "SELECT * FROM " & modUtility.SQLDelimit(Me.TableName) & _
-                    " WHERE " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.MachineId.ToString) & _
+        strBaseWhereClause = "SELECT * FROM " & Utility.SQLDelimit(Me.TableName) & _
+                    " WHERE " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.MachineId.ToString) & _
                     " = " & CStr(mt.Id)
         Select Case enmContent
             Case EFileTransferReportTypes.Download
                 strBaseWhereClause &= " AND " & _
-                    "(" & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(5) & _
-                    " OR " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(15) & _
+                    "(" & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(5) & _
+                    " OR " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(15) & _
                     ")"
             Case EFileTransferReportTypes.Upload
                 strBaseWhereClause &= " AND " & _
-                    "(" & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(11) & _
-                    " OR " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(14) & _
+                    "(" & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(11) & _
+                    " OR " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(14) & _
                             ")"
             Case EFileTransferReportTypes.AllTransfers
                 strBaseWhereClause &= " AND " & _
                     "(" & _
-                    modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(5) & " OR " & _
-                    modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(15) & " OR " & _
-                    modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(11) & " OR " & _
-                    modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(14) & _
+                    Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(5) & " OR " & _
+                    Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(15) & " OR " & _
+                    Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(11) & " OR " & _
+                    Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(14) & _
                             ")"
             Case Else
                 Return Nothing
@@ -422,26 +422,26 @@ Public Class DncFileHistoryRecords
         ' created before StartDate and stamped after EndDate; it spans the whole window and
         ' matches neither of the other tests.
         strBaseWhereClause &= " AND (" & _
-                "(" & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " <= " & modUtility.SQLDateTime(ddps.EndDate) & _
-                    " AND " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " >= " & modUtility.SQLDateTime(ddps.StartDate) & _
+                "(" & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " <= " & Utility.SQLDateTime(ddps.EndDate) & _
+                    " AND " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " >= " & Utility.SQLDateTime(ddps.StartDate) & _
                 ")" & _
                 " OR " & _
-                "(" & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " IS NOT NULL" & _
-                    " AND " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " <= " & modUtility.SQLDateTime(ddps.EndDate) & _
-                    " AND " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " >= " & modUtility.SQLDateTime(ddps.StartDate) & _
+                "(" & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " IS NOT NULL" & _
+                    " AND " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " <= " & Utility.SQLDateTime(ddps.EndDate) & _
+                    " AND " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " >= " & Utility.SQLDateTime(ddps.StartDate) & _
                 ")" & _
                 " OR " & _
-                "(" & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " IS NOT NULL" & _
-                    " AND " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " <= " & modUtility.SQLDateTime(ddps.EndDate) & _
-                    " AND " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " >= " & modUtility.SQLDateTime(ddps.StartDate) & _
+                "(" & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " IS NOT NULL" & _
+                    " AND " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " <= " & Utility.SQLDateTime(ddps.EndDate) & _
+                    " AND " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " >= " & Utility.SQLDateTime(ddps.StartDate) & _
                 ")" & _
             ")"
         ' Rows arrive in stamp order, so points are added chronologically.
-        strBaseWhereClause &= " ORDER BY " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString)
+        strBaseWhereClause &= " ORDER BY " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString)
         strSQLStatement = strBaseWhereClause
 
         ' One connection per call, and Using closes it even if the query throws.
-        Using oConn As New OleDbConnection(modUtility.DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
+        Using oConn As New OleDbConnection(Utility.DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
             oConn.Open()
             With oConn.CreateCommand
                 .CommandText = strSQLStatement
@@ -492,7 +492,7 @@ Public Class DncFileHistoryRecords
         iCount = 0
         Dim ptds As DncFileTransferDataPoints
         ptds = DncFileTransferDataPoints.Create(styleId, dtmUpdateTime)
-        Using oConn As New OleDbConnection(modUtility.DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
+        Using oConn As New OleDbConnection(Utility.DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
             oConn.Open()
 
             'BEGIN LAST PART-BEFORE TIME WINDOW
@@ -523,17 +523,17 @@ Public Class DncFileHistoryRecords
                 'only interested in this history entry several steps before our entry
                 '   we want last record for file start where file id = this file id but date < StartDate
                 '   alternatively, if file id not defined, last record for file start where date < Start Time
-                strSelectClause = "SELECT TOP 10 * FROM " & modUtility.SQLDelimit(Me.TableName) & _
-                                " WHERE " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.MachineId.ToString) & _
+                strSelectClause = "SELECT TOP 10 * FROM " & Utility.SQLDelimit(Me.TableName) & _
+                                " WHERE " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.MachineId.ToString) & _
                                 " = " & CStr(mt.Id)
                 strSelectClause &= vbNewLine & strBaseWhereClause
 
                 strWhereClause = vbNewLine & " AND (" & _
-                                modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " < " & _
-                                    modUtility.SQLDateTime(ptds.StartDate) & _
+                                Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " < " & _
+                                    Utility.SQLDateTime(ptds.StartDate) & _
                                 ")"
 
-                strOrderByClause = vbNewLine & " ORDER BY " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & _
+                strOrderByClause = vbNewLine & " ORDER BY " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & _
                                     " DESC"
                 strSQLStatement = strSelectClause & strWhereClause & strOrderByClause
 
@@ -574,21 +574,21 @@ Public Class DncFileHistoryRecords
                     ' Pulls in the earlier records of the transfer that is running at StartDate,
                     ' so its start is drawn even though it lies before the window.
                     strBaseWhereClause2 = vbNewLine & " AND (" & _
-                                    modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " < " & modUtility.SQLDateTime(ptds.StartDate) & _
+                                    Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " < " & Utility.SQLDateTime(ptds.StartDate) & _
                                     ")" & _
                                 vbNewLine & " AND (" & _
-                                    modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferId.ToString) & " = " & _
-                                    modUtility.SQLQuote(pfsId) & _
+                                    Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferId.ToString) & " = " & _
+                                    Utility.SQLQuote(pfsId) & _
                                     ")"
                     Dim strSQLStatement2 As String
 
-                    strSelectClause2 = "SELECT * FROM " & modUtility.SQLDelimit(Me.TableName) & _
-                                " WHERE " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.MachineId.ToString) & _
+                    strSelectClause2 = "SELECT * FROM " & Utility.SQLDelimit(Me.TableName) & _
+                                " WHERE " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.MachineId.ToString) & _
                                 " = " & CStr(mt.Id)
                     strSelectClause2 &= vbNewLine & strBaseWhereClause
 
                     strOrderByClause2 = vbNewLine & " ORDER BY " & _
-                        modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.Serial.ToString)
+                        Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Serial.ToString)
                     strSQLStatement2 = strSelectClause2 & strBaseWhereClause2 & strOrderByClause2
 
                     oCmd2.CommandText = strSQLStatement2
@@ -626,30 +626,30 @@ Public Class DncFileHistoryRecords
                 Dim strSelectClause3 As String
                 Dim strWhereClause3 As String
                 Dim strOrderByClause3 As String
-                strSelectClause3 = "SELECT * FROM " & modUtility.SQLDelimit(Me.TableName) & _
-                                " WHERE " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.MachineId.ToString) & _
+                strSelectClause3 = "SELECT * FROM " & Utility.SQLDelimit(Me.TableName) & _
+                                " WHERE " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.MachineId.ToString) & _
                                 " = " & CStr(mt.Id)
                 strSelectClause3 &= vbNewLine & strBaseWhereClause
 
                 strWhereClause3 = vbNewLine & " AND " & _
-                        modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.Serial.ToString) & " > " & CStr(iSerialPosition)
+                        Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Serial.ToString) & " > " & CStr(iSerialPosition)
                 ' This is the same window-overlap test as in the 1-day query.
                 strWhereClause3 &= vbNewLine & " AND (" & _
-                    "(" & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " <= " & modUtility.SQLDateTime(ptds.EndDate) & _
-                                vbNewLine & vbTab & vbTab & " AND " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " >= " & modUtility.SQLDateTime(ptds.StartDate) & _
+                    "(" & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " <= " & Utility.SQLDateTime(ptds.EndDate) & _
+                                vbNewLine & vbTab & vbTab & " AND " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " >= " & Utility.SQLDateTime(ptds.StartDate) & _
                             ")" & _
-                            vbNewLine & vbTab & " OR (" & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " IS NOT NULL" & _
-                                vbNewLine & vbTab & vbTab & " AND " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " <= " & modUtility.SQLDateTime(ptds.EndDate) & _
-                                vbNewLine & vbTab & vbTab & " AND " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " >= " & modUtility.SQLDateTime(ptds.StartDate) & _
+                            vbNewLine & vbTab & " OR (" & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " IS NOT NULL" & _
+                                vbNewLine & vbTab & vbTab & " AND " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " <= " & Utility.SQLDateTime(ptds.EndDate) & _
+                                vbNewLine & vbTab & vbTab & " AND " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " >= " & Utility.SQLDateTime(ptds.StartDate) & _
                             ")" & _
-                            vbNewLine & vbTab & " OR (" & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " IS NOT NULL" & _
-                                vbNewLine & vbTab & vbTab & " AND " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " <= " & modUtility.SQLDateTime(ptds.EndDate) & _
-                                vbNewLine & vbTab & vbTab & " AND " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " >= " & modUtility.SQLDateTime(ptds.StartDate) & _
+                            vbNewLine & vbTab & " OR (" & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " IS NOT NULL" & _
+                                vbNewLine & vbTab & vbTab & " AND " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.FileTransferCreateTime.ToString) & " <= " & Utility.SQLDateTime(ptds.EndDate) & _
+                                vbNewLine & vbTab & vbTab & " AND " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & " >= " & Utility.SQLDateTime(ptds.StartDate) & _
                             "))"
                 'this where clause means that the action is one that is part of the final filename choice, not 
                 '   that we are looking for entries with that particular part or file name
-                strOrderByClause3 = vbNewLine & " ORDER BY " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & _
-                                        ", " & modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.Serial.ToString)
+                strOrderByClause3 = vbNewLine & " ORDER BY " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.DateTimeStamp.ToString) & _
+                                        ", " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Serial.ToString)
                 strSQLStatement = strSelectClause3 & strWhereClause3 & strOrderByClause3
 
                 oCmd3.CommandText = strSQLStatement
@@ -731,7 +731,7 @@ Public Class DncFileHistoryRecords
                 End If
                 ' CStr on an enum gives its numeric value, which is what the Action column is
                 ' compared with.
-                strWhereCondition &= modUtility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & _
+                strWhereCondition &= Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & _
                             " = " & CStr(iCondition)
             End If
         Next

@@ -155,7 +155,7 @@ Public Class DncFileTransferDataPoints
   ''' space with no transfer.
   ''' </summary>
   Public Shared Function Create(ByVal styleId As MEvDataPoints.StyleId, ByVal dtmUpdateTime As DateTime) As DncFileTransferDataPoints
-    Dim f As ChartFilter = modUtility.Parameters.Filter
+    Dim f As ChartFilter = Utility.Parameters.Filter
     Dim dtmStartDate As DateTime
     Dim dtmEndDate As DateTime
     Dim m As DncFileTransferDataPoints

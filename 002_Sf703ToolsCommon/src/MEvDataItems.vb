@@ -195,7 +195,7 @@ Public Class MEvDataItems
         Get
             ' Resolved on first use and cached once it is not Nothing.
             If m_Parent Is Nothing Then
-                m_Parent = modUtility.MyData.MachineEventHandler
+                m_Parent = Utility.MyData.MachineEventHandler
             End If
             Return m_Parent
         End Get

@@ -201,7 +201,7 @@ Public MustInherit Class MEvDataPoints
     ''' </summary>
     Protected Shared Sub GetWindow(ByVal enmStyleId As StyleId, ByVal dtmUpdateTime As Date, ByRef dtmStartDate As Date, ByRef dtmEndDate As Date)
         dtmStartDate = dtmUpdateTime
-        If modUtility.Parameters.Filter.EnabledTimeSpanStartDate Then dtmStartDate = modUtility.Parameters.Filter.TimeSpanStartDate
+        If Utility.Parameters.Filter.EnabledTimeSpanStartDate Then dtmStartDate = Utility.Parameters.Filter.TimeSpanStartDate
         If enmStyleId = StyleId.OneDay Then
             dtmStartDate = dtmStartDate.Date
             dtmEndDate = dtmStartDate.AddDays(1)
@@ -215,9 +215,9 @@ Public MustInherit Class MEvDataPoints
     ''' Publishes this window as the report's effective span.
     ''' </summary>
     Protected Sub PublishEffectiveDates(ByVal dtmUpdateTime As Date)
-        modUtility.Parameters.EffectiveStartDate = StartDate
-        modUtility.Parameters.EffectiveEndDate = EndDate
-        modUtility.Parameters.EffectiveDateCalculationTime = dtmUpdateTime
+        Utility.Parameters.EffectiveStartDate = StartDate
+        Utility.Parameters.EffectiveEndDate = EndDate
+        Utility.Parameters.EffectiveDateCalculationTime = dtmUpdateTime
     End Sub
 
 End Class

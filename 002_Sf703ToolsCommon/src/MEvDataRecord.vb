@@ -1047,7 +1047,7 @@ Public Class MEvDataRecord
                 Select Case Me.Value.RoleId
                     Case MEvConstants.EMEvValueRoleId.Start, MEvConstants.EMEvValueRoleId.StatusTransition
                         ' More standard based on static item value
-                        start = modUtility.MyData.MachineEventHandler.DataRecords.GetStart(Me)
+                        start = Utility.MyData.MachineEventHandler.DataRecords.GetStart(Me)
                         ' The start record's value is shown here, not this record's own value. A
                         ' start record whose data status is NotRequired writes nothing, and a
                         ' start of Nothing writes nothing.
@@ -1102,7 +1102,7 @@ Public Class MEvDataRecord
         Select Case Me.Value.TypeId
             Case MEvConstants.EMEvValueTypeId.Session
                 ' check for erroneous marks added as interrupts, each attaches to the activity
-                Dim lstMark As List(Of MEvDataRecord) = modUtility.MyData.MachineEventHandler.DataRecords.GetMarks(Me)
+                Dim lstMark As List(Of MEvDataRecord) = Utility.MyData.MachineEventHandler.DataRecords.GetMarks(Me)
                 ' GetMarks may return Nothing, which writes no marks. Only entries whose role is
                 ' SessionMark take a number. For example, a list of mark, interrupt, mark prints
                 ' Mark 1 and Mark 2.

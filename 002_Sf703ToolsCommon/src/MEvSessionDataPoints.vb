@@ -165,7 +165,7 @@ Public Class MEvSessionDataPoint
   ''' identifier, when it is valid.
   ''' </summary>
   Private Function UtilizationSubcategory(ByVal blnIdle As Boolean) As MEvDataPoints.ESeriesSubcategoryActive
-    Dim f As ChartFilter = modUtility.Parameters.Filter
+    Dim f As ChartFilter = Utility.Parameters.Filter
     Dim intLevel As Integer = 0
     Dim di As MEvDataItem = MyBase.EvDataRecord.DataItemObject
     If di IsNot Nothing AndAlso di.Properties.RequiresIdentifier Then
@@ -266,7 +266,7 @@ Public Class MEvSessionDataPoints
   ''' (several items) and a normal and an exception category per item.
   ''' </summary>
   Public Shared Function Create(ByVal styleId As MEvDataPoints.StyleId, ByVal dtmUpdateTime As DateTime) As MEvSessionDataPoints
-    Dim f As ChartFilter = modUtility.Parameters.Filter
+    Dim f As ChartFilter = Utility.Parameters.Filter
     Dim dtmStartDate As DateTime
     Dim dtmEndDate As DateTime
     Dim m As MEvSessionDataPoints

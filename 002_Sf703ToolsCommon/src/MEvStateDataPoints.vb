@@ -248,15 +248,15 @@ Public Class MEvStateDataPoints
 
     If Not edi Is Nothing Then Diagnostics.Debug.Print(TypeName(edi.Properties.ValueList))
 
-    If modUtility.Parameters.Filter.EnabledTimeSpanStartDate Then
-      dtmStartDate = modUtility.Parameters.Filter.TimeSpanStartDate
+    If Utility.Parameters.Filter.EnabledTimeSpanStartDate Then
+      dtmStartDate = Utility.Parameters.Filter.TimeSpanStartDate
     Else
       dtmStartDate = dtmUpdateTime
     End If
     dtmBeginTime = DateAdd("d", -6, dtmUpdateTime.Date)
     If dtmBeginTime < dtmStartDate Then dtmStartDate = dtmBeginTime
     dtmEndTime = DateAdd("d", 7, dtmStartDate)
-    m = New MEvStateDataPoints(dtmStartDate, dtmEndTime, modUtility.Parameters.Filter.GetShift, styleId)
+    m = New MEvStateDataPoints(dtmStartDate, dtmEndTime, Utility.Parameters.Filter.GetShift, styleId)
     If edi Is Nothing Then
       Return Nothing
     Else
@@ -290,9 +290,9 @@ Public Class MEvStateDataPoints
         End With
       End If
       ' The effective dates are published only when a data set is returned.
-      modUtility.Parameters.EffectiveStartDate = m.StartDate
-      modUtility.Parameters.EffectiveEndDate = m.EndDate
-      modUtility.Parameters.EffectiveDateCalculationTime = dtmUpdateTime
+      Utility.Parameters.EffectiveStartDate = m.StartDate
+      Utility.Parameters.EffectiveEndDate = m.EndDate
+      Utility.Parameters.EffectiveDateCalculationTime = dtmUpdateTime
       Return m
     End If
   End Function
@@ -337,7 +337,7 @@ Public Class MEvStateDataPoints
     Dim r As Cht7DayDataPointsSet
 
     r = Cht7DayDataPointsSet.Create(ChtByDaysDataPoint.EDataClass.MachineEvent, MyBase.StartDate, MyBase.EndDate, MyBase.Shift, MyBase.Categories, MyBase.Style)
-    Dim f As ChartFilter = modUtility.Parameters.Filter
+    Dim f As ChartFilter = Utility.Parameters.Filter
     If f Is Nothing Then
       Return Nothing
 

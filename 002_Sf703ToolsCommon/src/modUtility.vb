@@ -5,10 +5,7 @@ Imports System.Windows.Forms
 Imports System.Xml.Serialization
 #End Region
 
-#Region "   modUtility"
-''' <summary>
-''' Called as Sf703ToolsCommon.Utility by ZalvaNix; the project imports it as modUtility too.
-''' </summary>
+#Region "   Utility"
 Public Module Utility
 
 #Region "Constants & Fields"
