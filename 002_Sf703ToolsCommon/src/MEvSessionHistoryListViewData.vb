@@ -72,7 +72,7 @@ Public Class MEvSessionHistoryListViewData
         ''' A session close runs from its ElapsedTime start to its time stamp. The identifier column
         ''' is added only for a data item that requires an identifier.
         ''' </summary>
-        Public Function GetRecordColumnDefintions(ByVal enmTypeId As ColumnDefinitions.TypeId) As ColumnDefinitions
+        Public Function GetRecordColumnDefinitions(ByVal enmTypeId As ColumnDefinitions.TypeId) As ColumnDefinitions
             Dim cds As New ColumnDefinitions
             cds.Items.Add(New ColumnDefinition("Start", "DataRecord.ElapsedTime.StartTime"))
             cds.Items.Add(New ColumnDefinition("End", "DataRecord.DateTimeStamp"))

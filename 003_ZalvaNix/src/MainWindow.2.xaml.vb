@@ -452,7 +452,7 @@ Partial Public Class MainWindow
             Dim view As New GridView
             view.AllowsColumnReorder = False
             Dim f As Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinitionsFactory = Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinitionsFactory.Create(EventData.DataItem)
-            Dim slvd As Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinitions = f.GetRecordColumnDefintions(Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinitions.TypeId.ListView)
+            Dim slvd As Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinitions = f.GetRecordColumnDefinitions(Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinitions.TypeId.ListView)
 
             For Each bindings As Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinition In slvd.Items
                 Dim bind As New GridViewColumn
