@@ -554,31 +554,30 @@ Public Class MEvDataRecords
             ' If no cycle time and no idle time, then get the idle time from the chart start
             ' to the current time.
             '
-            Dim tempTime As Date
-            Dim tempTime2 As Date
+            Dim dtmWindowEnd As Date
+            Dim dtmWindowStart As Date
             ' Fallback when nothing was summed: the whole window counts as idle. Example: with
             ' no bounds, idleTime is 86400 s. With a start of 08:00 and an end of 17:00 on the
             ' same day, it is 32400 s.
             If (cycleTime = 0) And (idleTime = 0) Then
 
                 If enableDateRangeEnd Then
-                    tempTime = dtmEndDateTime
+                    dtmWindowEnd = dtmEndDateTime
                 Else
-                    tempTime = Now
+                    dtmWindowEnd = Now
                 End If
 
                 If enableDateRangeStart Then
-                    tempTime2 = dtmStartDateTime
+                    dtmWindowStart = dtmStartDateTime
                 Else
                     ' Without a start bound, the window is the 24 hours before the end (or
                     ' before Now).
-                    tempTime2 = tempTime.Subtract(TimeSpan.FromDays(1))
+                    dtmWindowStart = dtmWindowEnd.Subtract(TimeSpan.FromDays(1))
                 End If
 
-                Dim tSpan As TimeSpan = tempTime.Subtract(tempTime2)
                 ' Whole seconds. A window longer than about 68 years would overflow the
                 ' Integer.
-                idleTime = CInt(tSpan.TotalSeconds)
+                idleTime = CInt(dtmWindowEnd.Subtract(dtmWindowStart).TotalSeconds)
 
             End If
 
@@ -1510,8 +1509,7 @@ Public Class MEvDataRecords
 
         listOfIds = Nothing
 
-        Dim dps As Cht7DayDataPointsSet = Build7DayDataPointsSet(dtmUpdateTime, diList, di, mch, MEvDataPoints.StyleId.SevenDay, oShift)
-        Return dps
+        Return Build7DayDataPointsSet(dtmUpdateTime, diList, di, mch, MEvDataPoints.StyleId.SevenDay, oShift)
 
     End Function
 
@@ -1639,7 +1637,7 @@ Public Class MEvDataRecords
 
                 ' The latest open row whose idle start is at or before EndDate, even one far
                 ' before StartDate.
-                Dim strSsOpen As String = strWhereFirstHalfZero _
+                strQuery = strWhereFirstHalfZero _
                              & vbCrLf & " AND " & SQLDelimit(MEvDataRecord.EFieldId.ValueRoleId.ToString) _
                                                         & " = " & CType(MEvConstants.EMEvValueRoleId.SessionOpen, Integer) _
                              & vbCrLf & " AND " & SQLDelimit(MEvDataRecord.EFieldId.IdleTimeStartTime.ToString) _
@@ -1647,7 +1645,6 @@ Public Class MEvDataRecords
                              & vbCrLf & " ORDER BY " & SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString) & " DESC"
 
                 '
-                strQuery = strSsOpen
                 '
                 Debug.Print("-----No completed sessions in time frame; get last uncompleted session... " & vbCrLf & strQuery)
                 '
@@ -1667,7 +1664,7 @@ Public Class MEvDataRecords
                     ' Any close stamped at or after that open's SessionStart, with no upper
                     ' bound, means the session is not treated as running. Only when none
                     ' exists is the open session added as the only point.
-                    Dim strSsLast As String = strWhereFirstHalfZero _
+                    strQuery = strWhereFirstHalfZero _
                                  & vbCrLf & " AND " & SQLDelimit(MEvDataRecord.EFieldId.ValueRoleId.ToString) _
                                                             & " = " & CType(MEvConstants.EMEvValueRoleId.SessionClose, Integer) _
                                  & vbCrLf & " AND " & SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString) _
@@ -1675,7 +1672,6 @@ Public Class MEvDataRecords
                                  & vbCrLf & " ORDER BY " & SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString) & " DESC"
 
                     '
-                    strQuery = strSsLast
                     '
                     Debug.Print("-----No completed sessions in time frame; get last uncompleted session... that isn't followed by a completed session " & vbCrLf & strQuery)
 
@@ -1710,7 +1706,7 @@ Public Class MEvDataRecords
                     ' The first open row whose idle start lies between the last SessionEnd and
                     ' EndDate, stamped at or after the last close row. Only that first row is
                     ' added.
-                    Dim strSscLast As String = strWhereFirstHalfZero _
+                    strQuery = strWhereFirstHalfZero _
                                                             & vbCrLf & " AND " & SQLDelimit(MEvDataRecord.EFieldId.ValueRoleId.ToString) _
                                                                                         & " = " & CType(MEvConstants.EMEvValueRoleId.SessionOpen, Integer) _
                                                             & vbCrLf & " AND " & SQLDelimit(MEvDataRecord.EFieldId.IdleTimeStartTime.ToString) _
@@ -1721,7 +1717,6 @@ Public Class MEvDataRecords
                                                                                         & " >= " & SQLDateTime(dbydpLast.EvDataRecord.DateTimeStamp) _
                                                     & vbCrLf & " ORDER BY " & SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString)
                     '
-                    strQuery = strSscLast
                     '
                     Debug.Print("-----Completed sessions end early, get next uncompleted session within time frame " & vbCrLf & strQuery)
                     '
@@ -1853,14 +1848,13 @@ Public Class MEvDataRecords
             If (dbdpsDayBreakDown.Items.Count = 0) Then
                 ' With no overlap, the latest state end at or before EndDate is used even when
                 ' it lies before StartDate, so the last known state is still shown.
-                Dim strSsLast As String = strWhereFirstHalfZero _
+                strQuery = strWhereFirstHalfZero _
                                             & " AND " & SQLDelimit(MEvDataRecord.EFieldId.ValueRoleId.ToString) _
                                             & " = " & CType(MEvConstants.EMEvValueRoleId.StateEndElapsedTime, Integer) _
                                             & " AND " & SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString) _
                                             & " <= " & SQLDateTime(dbdpsDayBreakDown.EndDate) _
                                             & " ORDER BY " & SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString) & " DESC"
                 '
-                strQuery = strSsLast
                 '
                 oCommand.CommandText = strQuery
                 '
@@ -1884,7 +1878,7 @@ Public Class MEvDataRecords
                 ' EndDate is added, and only that one.
                 If (dbydpLast.HasStateEnd) And (dbydpLast.StateEnd < dbdpsDayBreakDown.EndDate) Then
                     'Get first state start after the last state end before end of span
-                    Dim strSsLast As String = strWhereFirstHalfZero _
+                    strQuery = strWhereFirstHalfZero _
                                                 & " AND " & SQLDelimit(MEvDataRecord.EFieldId.ValueRoleId.ToString) _
                                                 & " = " & CType(MEvConstants.EMEvValueRoleId.StateBegins, Integer) _
                                                 & " AND " & SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString) _
@@ -1893,7 +1887,6 @@ Public Class MEvDataRecords
                                                 & " <= " & SQLDateTime(dbdpsDayBreakDown.EndDate) _
                                                 & " ORDER BY " & SQLDelimit(MEvDataRecord.EFieldId.DateTimeStamp.ToString)
                     '
-                    strQuery = strSsLast
                     '
                     oCommand.CommandText = strQuery
                     '
@@ -1942,7 +1935,7 @@ Public Class MEvDataRecords
             Return Nothing
         End If
 
-        Dim strEndSerialNumber As String
+        Dim strStartSerialNumber As String
         '
         '
         '
@@ -1954,7 +1947,7 @@ Public Class MEvDataRecords
                         '
                         ' the serial numbers point to the end record. They must now point to the original begin record
                         '
-                        strEndSerialNumber = dr.StartSerialNumber
+                        strStartSerialNumber = dr.StartSerialNumber
                     Case MEvConstants.EMEvValueRoleId.StateBegins
                         Return dr
                     Case Else
@@ -1968,7 +1961,7 @@ Public Class MEvDataRecords
                         '
                         ' the serial numbers point to the end record. They must now point to the original begin record
                         '
-                        strEndSerialNumber = dr.StartSerialNumber
+                        strStartSerialNumber = dr.StartSerialNumber
                     Case Else
                         Return Nothing
                 End Select
@@ -1985,7 +1978,7 @@ Public Class MEvDataRecords
         Dim strQuery As String = conStart _
             & SQLDelimit(TableName) _
             & vbCrLf & "WHERE " & SQLDelimit(MEvDataRecord.EFieldId.SerialNumber.ToString) _
-            & " = " & SQLQuote(strEndSerialNumber) _
+            & " = " & SQLQuote(strStartSerialNumber) _
             & vbCrLf & "AND " & SQLDelimit(MEvDataRecord.EFieldId.EditStatusId.ToString) _
             & " = " & MEvConstants.EMEvEditStatusId.Current.ToString("d")
         Using oCnn As New OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.HistoryDb))
@@ -2284,7 +2277,6 @@ Public Class MEvDataRecords
         ' count all records of the given role regardless of the
         ' start time and end time.
         '
-        Dim strFields As String = MEvDateRange.SQLFieldList
         '
         ' Create the SQL query
         '
@@ -2361,7 +2353,6 @@ Public Class MEvDataRecords
         ' start time and end time.
         '
 
-        Dim strFields As String = MEvDateRange.SQLFieldList
         '
         ' Create the SQL query
         '
@@ -2655,9 +2646,9 @@ Public Class MEvDataRecords
                         Try
                             nInsert = oCommand.ExecuteNonQuery()
                         Catch ex As Exception
-                            Dim stxx As String = ex.Message & vbCrLf & vbCrLf & strInsert
-                            Debug.Print(stxx)
-                            MsgBox(stxx)
+                            Dim strMessage As String = ex.Message & vbCrLf & vbCrLf & strInsert
+                            Debug.Print(strMessage)
+                            MsgBox(strMessage)
                             ' The original stays current, and no copy is returned.
                             Return Nothing
                         End Try
@@ -2757,9 +2748,9 @@ Public Class MEvDataRecords
             '
             Dim dtmTimeStamp As Date = Nothing
             Dim dtmIdleTimeStartTime As Date = Nothing
-            Dim tsElapsedTime As TimeSpan = Nothing
+            Dim tsIdleElapsedTime As TimeSpan = Nothing
             Dim dtmStartTime As Date = Nothing
-            Dim tsIdleTime As TimeSpan = Nothing
+            Dim tsRunElapsedTime As TimeSpan = Nothing
 
             Dim iBadParts As Integer = 0
             Dim nominalSeconds As Integer = 0
@@ -2773,7 +2764,7 @@ Public Class MEvDataRecords
             Dim strInsertValues As New StringBuilder
 
             ' Track if the Mark Time is not changing to a new value.
-            Dim MarkTimeNewValue As Boolean = False
+            Dim bStoredTimeStampKept As Boolean = False
 
             ' Derived columns use variables set by earlier columns in this loop: DateOnly and
             ' TimeOnly use the stamp, elapsed spans use the stamp and start, and idle spans
@@ -2799,12 +2790,12 @@ Public Class MEvDataRecords
                         Select Case oField
                             Case MEvDataRecord.EFieldId.DateTimeStamp
                                 ' EndTime takes precedence over MarkTime, and the stored stamp
-                                ' is used when neither is given. MarkTimeNewValue becomes True
+                                ' is used when neither is given. bStoredTimeStampKept becomes True
                                 ' only in that last case.
                                 If Not uv.GetNewTimestamp(PendingChange.EChangeId.EndTime, dtmTimeStamp) Then
                                     If Not uv.GetNewTimestamp(PendingChange.EChangeId.MarkTime, dtmTimeStamp) Then
                                         dtmTimeStamp = oDataReader.GetDateTime(iField)
-                                        MarkTimeNewValue = True
+                                        bStoredTimeStampKept = True
                                     End If
                                 End If
                                 strFieldNewValue = SQLDateTime(dtmTimeStamp)
@@ -2819,38 +2810,38 @@ Public Class MEvDataRecords
                                 If Not uv.GetNewTimestamp(PendingChange.EChangeId.StartTime, dtmStartTime) Then
                                     dtmStartTime = oDataReader.GetDateTime(iField)
                                 End If
-                                ' Run span (tsIdleTime) = end stamp minus run start. Example: end
+                                ' Run span = end stamp minus run start. Example: end
                                 ' 10:30 and start 09:45 give 2700 s, so ElapsedTimeTotalDays is 0.
-                                tsIdleTime = dtmTimeStamp.Subtract(dtmStartTime)
+                                tsRunElapsedTime = dtmTimeStamp.Subtract(dtmStartTime)
                                 strFieldNewValue = SQLDateTime(dtmStartTime)
 
                             Case MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
-                                strFieldNewValue = CType(tsIdleTime.TotalSeconds, Double).ToString
+                                strFieldNewValue = tsRunElapsedTime.TotalSeconds.ToString
 
                             Case MEvDataRecord.EFieldId.ElapsedTimeTotalDays
-                                strFieldNewValue = CType(tsIdleTime.Days, Integer).ToString
+                                strFieldNewValue = tsRunElapsedTime.Days.ToString
 
                             Case MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay
-                                strFieldNewValue = SQLTimeOnly(DateTime.Today.Add(tsIdleTime))
+                                strFieldNewValue = SQLTimeOnly(DateTime.Today.Add(tsRunElapsedTime))
 
                             Case MEvDataRecord.EFieldId.IdleTimeStartTime
                                 If Not uv.GetNewTimestamp(PendingChange.EChangeId.NextIdleStart, dtmIdleTimeStartTime) Then
                                     dtmIdleTimeStartTime = oDataReader.GetDateTime(iField)
                                 End If
-                                ' Idle span (tsElapsedTime) = run start minus idle start. Example:
+                                ' Idle span = run start minus idle start. Example:
                                 ' start 09:45 and idle start 09:30 give 900 s. This value also
                                 ' feeds the NextIdle columns through the copy helper.
-                                tsElapsedTime = dtmStartTime.Subtract(dtmIdleTimeStartTime)
+                                tsIdleElapsedTime = dtmStartTime.Subtract(dtmIdleTimeStartTime)
                                 strFieldNewValue = SQLDateTime(dtmIdleTimeStartTime)
 
                             Case MEvDataRecord.EFieldId.IdleTimeTotalSeconds
-                                strFieldNewValue = CType(tsElapsedTime.TotalSeconds, Double).ToString
+                                strFieldNewValue = tsIdleElapsedTime.TotalSeconds.ToString
 
                             Case MEvDataRecord.EFieldId.IdleTimeTotalDays
-                                strFieldNewValue = CType(tsElapsedTime.Days, Integer).ToString
+                                strFieldNewValue = tsIdleElapsedTime.Days.ToString
 
                             Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay
-                                strFieldNewValue = SQLTimeOnly(DateTime.Today.Add(tsElapsedTime))
+                                strFieldNewValue = SQLTimeOnly(DateTime.Today.Add(tsIdleElapsedTime))
 
                             Case MEvDataRecord.EFieldId.BadPartsThisCycle
                                 If Not uv.GetNewBadPartsThisCycle(iBadParts) Then
@@ -2868,14 +2859,14 @@ Public Class MEvDataRecords
                             ' ValueReason to NULL. When the stored stamp is kept, both are
                             ' copied unchanged.
                             Case MEvDataRecord.EFieldId.ValueStatusId
-                                If MarkTimeNewValue Then
+                                If bStoredTimeStampKept Then
                                     bNoMapping = True
                                 Else
                                     strFieldNewValue = MEvConstants.EMEvValueStatusId.Normal.ToString("d")
                                 End If
 
                             Case MEvDataRecord.EFieldId.ValueReason
-                                If MarkTimeNewValue Then
+                                If bStoredTimeStampKept Then
                                     bNoMapping = True
                                 Else
                                     strFieldNewValue = "NULL"
@@ -2896,7 +2887,7 @@ Public Class MEvDataRecords
                                     , iField _
                                     , oField _
                                     , originalRecord _
-                                    , tsElapsedTime _
+                                    , tsIdleElapsedTime _
                                     , TimeSpan.Zero _
                                     , ud _
                                     , strFieldNewValue _
@@ -2952,7 +2943,7 @@ Public Class MEvDataRecords
     ''' <param name="i"></param>
     ''' <param name="fieldId"></param>
     ''' <param name="originalRecord"></param>
-    ''' <param name="newIdleElapsedTime2"></param>
+    ''' <param name="newIdleElapsedTime"></param>
     ''' <param name="newRunElapsedTime"></param>
     ''' <param name="ud"></param>
     ''' <param name="value"></param>
@@ -2963,7 +2954,7 @@ Public Class MEvDataRecords
                 , ByVal i As Integer _
                 , ByVal fieldId As MEvDataRecord.EFieldId _
                 , ByVal originalRecord As MEvDataRecord _
-                , ByVal newIdleElapsedTime2 As TimeSpan _
+                , ByVal newIdleElapsedTime As TimeSpan _
                 , ByVal newRunElapsedTime As TimeSpan _
                 , ByVal ud As EditingUserAndDate _
                 , ByRef value As String _
@@ -3142,11 +3133,11 @@ Public Class MEvDataRecords
                 ' TimeSpan.Zero, so a mark copy gets 0 here. Example: 900 s gives "900" and 0
                 ' days.
                 Case MEvDataRecord.EFieldId.NextIdleElapsedTimeTotalSeconds
-                    value = newIdleElapsedTime2.TotalSeconds.ToString
+                    value = newIdleElapsedTime.TotalSeconds.ToString
                 Case MEvDataRecord.EFieldId.NextIdleElapsedTimeTotalDays
-                    value = newIdleElapsedTime2.Days.ToString
+                    value = newIdleElapsedTime.Days.ToString
                 Case MEvDataRecord.EFieldId.NextIdleElapsedTimeFractionOfDay
-                    value = SQLTimeOnly(DateTime.Today.Add(newIdleElapsedTime2))
+                    value = SQLTimeOnly(DateTime.Today.Add(newIdleElapsedTime))
                 Case MEvDataRecord.EFieldId.Shadowed
                     value = SQLBoolean(False)
                 Case MEvDataRecord.EFieldId.GoodPartsThisCycle
@@ -3506,7 +3497,7 @@ Public Class MEvDataRecords
             '
             Dim dtmTimeStamp As Date = Nothing
             Dim dtmStartTime As Date = Nothing
-            Dim tsIdleTime As TimeSpan = Nothing
+            Dim tsRunElapsedTime As TimeSpan = Nothing
 
             '
             ' build insert query in two parts
@@ -3544,17 +3535,17 @@ Public Class MEvDataRecords
                                 If Not uv.GetNewTimestamp(PendingChange.EChangeId.StartTime, dtmStartTime) Then
                                     dtmStartTime = oDataReader.GetDateTime(iField)
                                 End If
-                                ' Run span (tsIdleTime) = mark stamp minus start. Example: mark
+                                ' Run span = mark stamp minus start. Example: mark
                                 ' 11:10 and start 10:40 give 1800 s. DateTimeStamp must come before
                                 ' ElapsedTimeStartTime in the row for this to use the new stamp.
-                                tsIdleTime = dtmTimeStamp.Subtract(dtmStartTime)
+                                tsRunElapsedTime = dtmTimeStamp.Subtract(dtmStartTime)
                                 strFieldNewValue = SQLDateTime(dtmStartTime)
                             Case MEvDataRecord.EFieldId.ElapsedTimeTotalSeconds
-                                strFieldNewValue = CType(tsIdleTime.TotalSeconds, Double).ToString
+                                strFieldNewValue = tsRunElapsedTime.TotalSeconds.ToString
                             Case MEvDataRecord.EFieldId.ElapsedTimeTotalDays
-                                strFieldNewValue = CType(tsIdleTime.Days, Integer).ToString
+                                strFieldNewValue = tsRunElapsedTime.Days.ToString
                             Case MEvDataRecord.EFieldId.ElapsedTimeFractionOfDay
-                                strFieldNewValue = SQLTimeOnly(DateTime.Today.Add(tsIdleTime))
+                                strFieldNewValue = SQLTimeOnly(DateTime.Today.Add(tsRunElapsedTime))
 
                             Case Else
                                 ' All remaining columns go through the copy helper. Passing
@@ -3732,9 +3723,9 @@ Public Class MEvDataRecords
                                 tsNextIdleElapsedTime = dtmStartTime.Subtract(dtmNextIdleStart)
                                 strFieldNewValue = SQLDateTime(dtmNextIdleStart)
                             Case MEvDataRecord.EFieldId.IdleTimeTotalSeconds
-                                strFieldNewValue = CType(tsNextIdleElapsedTime.TotalSeconds, Double).ToString
+                                strFieldNewValue = tsNextIdleElapsedTime.TotalSeconds.ToString
                             Case MEvDataRecord.EFieldId.IdleTimeTotalDays
-                                strFieldNewValue = CType(tsNextIdleElapsedTime.Days, Integer).ToString
+                                strFieldNewValue = tsNextIdleElapsedTime.Days.ToString
                             Case MEvDataRecord.EFieldId.IdleTimeFractionOfDay
                                 strFieldNewValue = SQLTimeOnly(DateTime.Today.Add(tsNextIdleElapsedTime))
 
@@ -3933,11 +3924,10 @@ Public Class MEvDataRecords
         ' Failures are shown in a message box and not rethrown, so the caller goes on to
         ' re-read the current record.
         Try
-            Dim oCommand2 As OleDbCommand = oCnn.CreateCommand()
-            oCommand2.CommandText = strSQLLogReplace
-            Dim nUpdate1 As Integer
+            Dim oCommand As OleDbCommand = oCnn.CreateCommand()
+            oCommand.CommandText = strSQLLogReplace
             Try
-                nUpdate1 = oCommand2.ExecuteNonQuery()
+                oCommand.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.Message & vbCrLf & vbCrLf & strSQLLogReplace)
             End Try
