@@ -219,16 +219,16 @@ Public Class ChartParameters
             Catch rX As Xml.XmlException
                 blnHasError = True
                 strError = "Cannot load command file: " & rX.SourceUri.ToString & _
-                           Chr(13) & Chr(10) & Chr(13) & Chr(10) & _
+                           vbCrLf & vbCrLf & _
                            rX.Message & _
-                           Chr(13) & Chr(10)
+                           vbCrLf
 
             Catch rE As Exception
                 blnHasError = True
                 strError = "Cannot load command file: " & strName & _
-                           Chr(13) & Chr(10) & Chr(13) & Chr(10) & _
+                           vbCrLf & vbCrLf & _
                            rE.Message & _
-                           Chr(13) & Chr(10)
+                           vbCrLf
             End Try
 
             If blnHasError Then
@@ -289,12 +289,8 @@ Public Class ChartParameters
     ''' </summary>
     Public Overrides ReadOnly Property IsValid() As Boolean
         Get
-            Dim enmDbProviderId As EDbProviderId
-            Dim enmCT As EChartType
-
             If Not Validated Then
-                enmDbProviderId = DbProviderId
-                If enmDbProviderId = EDbProviderId.Undefined Then
+                If DbProviderId = EDbProviderId.Undefined Then
                     m_blnIsValid = False
                 Else
                     m_blnIsValid = [Enum].IsDefined(GetType(EDbProviderId), DbProviderId)
@@ -310,8 +306,7 @@ Public Class ChartParameters
 
                 If m_blnIsValid Then
                     If [Enum].IsDefined(GetType(EChartType), ChartType) Then
-                        enmCT = ChartType
-                        If enmCT = EChartType.Undefined Then
+                        If ChartType = EChartType.Undefined Then
                             m_blnIsValid = False
                         Else
                             m_blnIsValid = True
@@ -594,8 +589,8 @@ Public Class ChartParameters
     End Property
 
     ''' <summary>
-    ''' An explicitly set value overrides the filter's start. In the code shown nothing resets
-    ''' the override flag, so the override stays once set.
+    ''' An explicitly set value overrides the filter's start. Nothing resets the override flag, so
+    ''' the override stays once set.
     ''' </summary>
     Public Property EffectiveStartDate As Date
         Get
@@ -651,8 +646,6 @@ Public Class ChartParameters
         Get
             Dim sb As StringBuilder
             Dim rF As ChartFilter
-            Dim enmTSC1 As ChartFilterTimeSpan.ETimeSpanChoice
-            Dim enmTSC2 As ChartFilterTimeSpan.ETimeSpanChoice
 
             ' The utilization chart uses only the filter's own description and ignores any
             ' effective dates.
@@ -683,16 +676,14 @@ Public Class ChartParameters
 
             rF = Filter
             If rF.TimeSpanSpecification.IsDefinedTimeSpanChoice Then
-                enmTSC1 = rF.TimeSpanSpecification.TimeSpanChoice
-                Select Case enmTSC1
+                Select Case rF.TimeSpanSpecification.TimeSpanChoice
                     ' The All choice adds no text.
                     Case ChartFilterTimeSpan.ETimeSpanChoice.All
 
                     Case Else
                         sb.AppendFormat("Specified time span = {0}", rF.TimeSpanSpecification.TimeSpanChoiceName)
 
-                        enmTSC2 = rF.TimeSpanSpecification.TimeSpanChoice
-                        Select Case enmTSC2
+                        Select Case rF.TimeSpanSpecification.TimeSpanChoice
                             Case ChartFilterTimeSpan.ETimeSpanChoice.Custom
                                 If rF.EnabledTimeSpanStartDate Or rF.EnabledTimeSpanEndDate Then
                                     sb.Append(": ")

@@ -565,7 +565,6 @@ Public Class Cht7DayDataPointsSet
                     ' single-bucket branch below is used.
                     Case MEvDataPoints.StyleId.DailyDetail
                         NumberOfDaySegments = 1
-                        NumberOfDaySegments = 1
                     Case MEvDataPoints.StyleId.Compressed1Day
                         NumberOfDaySegments = 1
                         ' Seven series, one per whole day.

@@ -178,16 +178,15 @@ Public Class ChtByDaysDataPoint
     ''' zero, and the records are empty.
     ''' </summary>
     Public Shared Function Empty(enmDataClass As EDataClass) As ChtByDaysDataPoint
-        Dim bdp As ChtByDaysDataPoint = New ChtByDaysDataPoint(enmDataClass, _
-                                                               TimeSerial(0, 0, 0), _
-                                                               TimeSerial(0, 0, 0), _
-                                                               TimeSerial(0, 0, 0), _
-                                                               TimeSpan.Zero, _
-                                                               Cht7DayDataCategory.Empty, _
-                                                               TimeSerial(0, 0, 0), _
-                                                               TimeSpan.Zero, _
-                                                               Nothing)
-        Return bdp
+        Return New ChtByDaysDataPoint(enmDataClass, _
+                                      TimeSerial(0, 0, 0), _
+                                      TimeSerial(0, 0, 0), _
+                                      TimeSerial(0, 0, 0), _
+                                      TimeSpan.Zero, _
+                                      Cht7DayDataCategory.Empty, _
+                                      TimeSerial(0, 0, 0), _
+                                      TimeSpan.Zero, _
+                                      Nothing)
     End Function
 
    
@@ -310,7 +309,6 @@ Public Class ChtByDaysDataPoint
     ''' </summary>
     Public Function ToDpValues() As String
         Dim sb As New System.Text.StringBuilder()
-        Dim categoryBaseDP As Cht7DayDataCategory = Me.Category
 
         Dim recordNumber As Integer = 0
 
@@ -374,13 +372,13 @@ Public Class ChtByDaysDataPoint
     Private Function AppendDpValues(sb As StringBuilder, bdp As ChtDataPoint, categoryBaseDP As Cht7DayDataCategory, context As ChtDataRecord.FormatContext) As String
         Dim dr As ChtDataRecord = bdp.DataRecord
         Dim mdr As MEvDataRecord = TryCast(dr, MEvDataRecord)
-        Dim blnDebug_CheckCompleted As Boolean
+        Dim blnCompleted As Boolean
         Dim dtmStart, dtmEnd As Date
         Dim sdp As MEvSessionDataPoint
 
         If dr IsNot Nothing Then
             If mdr IsNot Nothing Then
-                blnDebug_CheckCompleted = False
+                blnCompleted = False
                 ' These Now() defaults are overwritten on every branch below.
                 dtmStart = Now()
                 dtmEnd = Now()
@@ -391,8 +389,8 @@ Public Class ChtByDaysDataPoint
                             ' An idle record counts as completed only if the bar started before
                             ' its stamp. Its span then runs from IdleTime.StartTime to the start
                             ' of the following elapsed time, or to the stamp.
-                            blnDebug_CheckCompleted = (Me.ActualStartTime < mdr.DateTimeStamp)
-                            If blnDebug_CheckCompleted Then
+                            blnCompleted = (Me.ActualStartTime < mdr.DateTimeStamp)
+                            If blnCompleted Then
                                 dtmStart = mdr.IdleTime.StartTime
                                 If mdr.ElapsedTime.Exists Then
                                     dtmEnd = mdr.ElapsedTime.StartTime
@@ -406,8 +404,8 @@ Public Class ChtByDaysDataPoint
                         Case Else
                             ' A record is completed when it has an elapsed time. Otherwise it is
                             ' treated as current and measured from its stamp up to Now().
-                            blnDebug_CheckCompleted = mdr.ElapsedTime.Exists
-                            If blnDebug_CheckCompleted Then
+                            blnCompleted = mdr.ElapsedTime.Exists
+                            If blnCompleted Then
                                 dtmStart = mdr.ElapsedTime.StartTime
                                 dtmEnd = mdr.DateTimeStamp
                             Else
@@ -416,8 +414,8 @@ Public Class ChtByDaysDataPoint
                             End If
                     End Select
                 Else
-                    blnDebug_CheckCompleted = mdr.ElapsedTime.Exists
-                    If blnDebug_CheckCompleted Then
+                    blnCompleted = mdr.ElapsedTime.Exists
+                    If blnCompleted Then
                         dtmStart = mdr.ElapsedTime.StartTime
                         dtmEnd = mdr.DateTimeStamp
                     Else
@@ -442,7 +440,7 @@ Public Class ChtByDaysDataPoint
                         End If
                 End Select
 
-                If blnDebug_CheckCompleted Then
+                If blnCompleted Then
                     sb.Append(ControlChars.NewLine + indentTitle + categoryBaseDP.ToString + " (completed)")
                 Else
                     sb.Append(ControlChars.NewLine + indentTitle + categoryBaseDP.ToString + " (current status)")
@@ -459,7 +457,7 @@ Public Class ChtByDaysDataPoint
 
                 sb.AppendFormat(ControlChars.NewLine + indentText + "Started: {0}", dtmStart)
 
-                If blnDebug_CheckCompleted Then
+                If blnCompleted Then
                     sb.AppendFormat(ControlChars.NewLine + indentText + "Ended: {0}", _
                                     dtmEnd)
                 End If
@@ -573,7 +571,7 @@ Public Class ChtByDaysDataPoint
     ''' 08:30–09:00, part 09:15–10:00 gives other 0:30, overall 0:30, other 0:15, overall 0:45.
     ''' The parts of a session that lie before or after the bar are left out.
     ''' </summary>
-    Public Function GetSummaryElaspedTimeSegments() As ChtMachineDataSummaryTimeSegments
+    Public Function GetSummaryElapsedTimeSegments() As ChtMachineDataSummaryTimeSegments
         Try
             Dim timeSegments As New ChtMachineDataSummaryTimeSegments()
             Dim consolidatedPoint As ChtDataPoint = Nothing

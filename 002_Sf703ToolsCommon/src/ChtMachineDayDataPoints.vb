@@ -44,8 +44,7 @@ Public Class ChtMachineDayDataPoints
         If o7DDP Is Nothing Then
             Return Nothing
         End If
-        Dim value As New ChtMachineDayDataPoints(o7DDP.DataClass, intOffset, o7DDP.BeginTime, o7DDP.EndTime, o7DDP.Shift, oMachineTool, o7DDPS, o7DDP, oDataItem, barIdentifierTypeId)
-        Return value
+        Return New ChtMachineDayDataPoints(o7DDP.DataClass, intOffset, o7DDP.BeginTime, o7DDP.EndTime, o7DDP.Shift, oMachineTool, o7DDPS, o7DDP, oDataItem, barIdentifierTypeId)
     End Function
 
     Public Property DataItem() As MEvDataItem
@@ -144,9 +143,9 @@ Public Class ChtMachineDayDataPoints
     Private Function InitializeBarIdentifierDataItem() As Boolean
         Dim tsProduction As TimeSpan = TimeSpan.Zero
         Dim tsTotal As TimeSpan = TimeSpan.Zero
-        Dim founderOfProduction As Boolean = False
-        Dim founderOfNormalProduction As Boolean = False
-        Dim founderOfExceptionalProduction As Boolean = False
+        Dim foundProduction As Boolean = False
+        Dim foundNormalProduction As Boolean = False
+        Dim foundExceptionalProduction As Boolean = False
         For Each dp As ChtByDaysDataPoint In Me.Points
             ' Three categories count as production: ProductionNormal, ProductionFootNoteA and
             ' ProductionException. IsException decides which flag is set, not the category id.
@@ -155,13 +154,13 @@ Public Class ChtMachineDayDataPoints
                 MEvDataPoints.ESeriesCategory.ProductionFootNoteA, MEvDataPoints.ESeriesCategory.ProductionException
                     If dp.Category.IsException Then
                         ' Exception.
-                        founderOfExceptionalProduction = True
+                        foundExceptionalProduction = True
                     Else
                         'Normal
-                        founderOfNormalProduction = True
+                        foundNormalProduction = True
                     End If
                     tsProduction = tsProduction.Add(dp.ActualDuration)
-                    founderOfProduction = True
+                    foundProduction = True
             End Select
             ' InCycle and Normal points are left out of the denominator. Every other category,
             ' production included, counts toward the total.
@@ -178,9 +177,9 @@ Public Class ChtMachineDayDataPoints
         If tsProduction.Milliseconds >= 500 Then
             tsRoundedProduction = tsRoundedProduction.Add(TimeSpan.FromSeconds(1))
         End If
-        Me.MyIsBarVisible = founderOfProduction
-        Me.MyHasExceptionPoints = founderOfExceptionalProduction
-        Me.MyHasNormalPoints = founderOfNormalProduction
+        Me.MyIsBarVisible = foundProduction
+        Me.MyHasExceptionPoints = foundExceptionalProduction
+        Me.MyHasNormalPoints = foundNormalProduction
 
         Dim sb As New StringBuilder
         sb.AppendLine(Me.DataItem.ItemName)
@@ -218,8 +217,7 @@ Public Class ChtMachineDayDataPoints
 
     Public Function GetSummaryText() As ChtMachineDaySummaryText
         Dim dTimes As ChtMachineDaySummaryTimes = ChtMachineDaySummaryTimes.Create(Me.BeginTime, Me.EndTime, Me.Shift)
-        Dim t As ChtMachineDaySummaryText = dTimes.GetSummaryText(Me.MachineTool, Me)
-        Return t
+        Return dTimes.GetSummaryText(Me.MachineTool, Me)
     End Function
 
     ''' <summary>
@@ -351,10 +349,10 @@ Public Class ChtMachineDayDataPointsSet
 
         Return Nothing
     End Function
-    Public Sub CreateAndAdd(ByVal machineSelection As MachineTool, ByVal o7dsdps As Cht7DayDataPointsSet, ByVal oDataItem As MEvDataItem, ByVal barIdentifierTypeId As ChtMachineDayDataPoints.EBarIdentifierTypeId)
+    Public Sub CreateAndAdd(ByVal oMachineTool As MachineTool, ByVal o7DDPS As Cht7DayDataPointsSet, ByVal oDataItem As MEvDataItem, ByVal barIdentifierTypeId As ChtMachineDayDataPoints.EBarIdentifierTypeId)
         ' The current count becomes the new bar's offset, so bars are numbered 0, 1, 2 and so on
         ' in the order added. A bar that Create rejects is dropped silently and uses up no offset.
-        Dim dp As ChtMachineDayDataPoints = ChtMachineDayDataPoints.Create(machineSelection, o7dsdps, Me.DataPointsSet.Count, oDataItem, barIdentifierTypeId)
+        Dim dp As ChtMachineDayDataPoints = ChtMachineDayDataPoints.Create(oMachineTool, o7DDPS, Me.DataPointsSet.Count, oDataItem, barIdentifierTypeId)
         If Not dp Is Nothing Then
             Me.DataPointsSet.Add(dp)
         End If

@@ -17,7 +17,7 @@ Partial Public Class ChtMachineDaySummaryTimes
         For Each bar As ChtByDaysDataPoints In bars
             If bar Is Nothing Then Continue For
             For Each dp As ChtByDaysDataPoint In bar.Points
-                segments = dp.GetSummaryElaspedTimeSegments()
+                segments = dp.GetSummaryElapsedTimeSegments()
                 If segments Is Nothing Then Continue For
                 For Each s As ChtMachineDataSummaryTimeSegment In segments.Items
                     Me.SummaryElapsedTime(s.TypeId) = Me.SummaryElapsedTime(s.TypeId).Add(s.ElapsedTime)

@@ -287,15 +287,15 @@ Public Class MachineUtilizationCombined
     ''' category numbers index this set.
     ''' </summary>
     Friend Shared Function CreateCategories() As Cht7DayDataCategories
-        Dim oMES As ChartFilter = Parameters.Filter
-        If oMES Is Nothing Then
+        Dim oFilter As ChartFilter = Parameters.Filter
+        If oFilter Is Nothing Then
             Return Nothing
         End If
 
         ' The event identifier counts only when it is enabled and its value is not empty;
         ' Len(Nothing) is 0.
-        Dim blnEventIdOK As Boolean = (oMES.EnabledEventIdentifier And (0 < Len(oMES.EventIdentifierValue)))
-        Dim lstEvSr As Generic.List(Of MEvDataItem) = oMES.GetEventDataItemList
+        Dim blnEventIdOK As Boolean = (oFilter.EnabledEventIdentifier And (0 < Len(oFilter.EventIdentifierValue)))
+        Dim lstDataItems As Generic.List(Of MEvDataItem) = oFilter.GetEventDataItemList
 
         Dim oCats As Cht7DayDataCategories = New Cht7DayDataCategories(Cht7DayDataCategory.EDisplayNoDataRule.EmptySpace)
 
@@ -318,7 +318,7 @@ Public Class MachineUtilizationCombined
                     ' identifier gets 4 categories: Set/Running plus A1 when the identifier is not
                     ' usable, or A1 and A2 when it is. An item not requiring one gets only Set and
                     ' Running.
-                    For Each oMEV As MEvDataItem In lstEvSr
+                    For Each oMEV As MEvDataItem In lstDataItems
                         For Each enmSbA As MEvDataPoints.ESeriesSubcategoryActive In [Enum].GetValues(GetType(MEvDataPoints.ESeriesSubcategoryActive))
                             Dim blnShowSeriesType As Boolean = False
                             Select Case enmSbA
@@ -349,7 +349,7 @@ Public Class MachineUtilizationCombined
                 Case MEvDataPoints.ESeriesCategory.SessionSetup
                     ' Setup categories appear only when there is more than one event item, and
                     ' then only for the None combined subcategory.
-                    If 1 < lstEvSr.Count Then
+                    If 1 < lstDataItems.Count Then
                         For Each enmSbC As MEvDataPoints.ESeriesSubCategoryCombined In [Enum].GetValues(GetType(MEvDataPoints.ESeriesSubCategoryCombined))
                             Dim blnShowSbC As Boolean = False
                             Select Case enmSbC
@@ -371,7 +371,7 @@ Public Class MachineUtilizationCombined
     End Function
 
     ''' <summary>This Property gets the tool tip text of the specified category.</summary>
-    ''' <param name="oCategory">The MeasurementCategory for which the tool tip is needed.</param>
+    ''' <param name="oCategory">The category for which the tool tip is needed.</param>
     ''' <returns><see cref="System.String">String</see></returns>
     ''' <remarks></remarks>
     Default Public ReadOnly Property ToolTip(ByVal oCategory As Cht7DayDataCategory) As String
@@ -390,7 +390,7 @@ Public Class MachineUtilizationCombined
     End Property
 
     ''' <summary>This Property gets the time span accumulated for the specified category.</summary>
-    ''' <param name="oCategory">The MeasurementCategory for which the time span is needed.</param>
+    ''' <param name="oCategory">The category for which the time span is needed.</param>
     ''' <returns><see cref="System.TimeSpan">TimeSpan</see></returns>
     ''' <remarks></remarks>
     Public Property SeriesTimeSpan(ByVal oCategory As Cht7DayDataCategory) As TimeSpan
@@ -447,7 +447,7 @@ Public Class MachineUtilizationCombined
     End Property
 
     ''' <summary>This Property gets the count of values accumulated for the specified category.</summary>
-    ''' <param name="oCategory">The MeasurementCategory for which the count is needed.</param>
+    ''' <param name="oCategory">The category for which the count is needed.</param>
     ''' <returns><see cref="System.Int32">Int32</see></returns>
     ''' <remarks></remarks>
     Public Property SeriesCount(ByVal oCategory As Cht7DayDataCategory) As Integer
@@ -484,7 +484,7 @@ Public Class MachineUtilizationCombined
     End Property
 
     ''' <summary>This shared Function gets the series name of the specified category.</summary>
-    ''' <param name="oCategory">The MeasurementCategory for which the name is needed.</param>
+    ''' <param name="oCategory">The category for which the name is needed.</param>
     ''' <returns><see cref="System.String">String</see></returns>
     ''' <remarks></remarks>
     Public Shared Function SeriesName(ByVal oCategory As Cht7DayDataCategory) As String
