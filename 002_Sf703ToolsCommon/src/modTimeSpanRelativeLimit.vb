@@ -197,7 +197,7 @@ Friend Module modTimeSpanRelativeLimit
 
     ''' <summary>
     ''' Week offset from the quarter start to the start of its second (intMonthInQuarter 1) or third
-    ''' (2) month. L454 gives 4 and 9, L544 gives 5 and 9, and any other value gives 4 and 8. The
+    ''' (2) month. Weeks_4_5_4 gives 4 and 9, Weeks_5_4_4 gives 5 and 9, and any other value gives 4 and 8. The
     ''' quarter's first month, 0, falls through to 0.
     ''' </summary>
     Private Function MonthInQuarterToFiscalQuarterMonthFirstWeekOffset(ByVal intMonthInQuarter As Integer, ByVal enmQML As ZenvoRio.Configuration.ReportFilterFiscalQuarterMonthLengthsIdEnum) As Integer
@@ -229,7 +229,7 @@ Friend Module modTimeSpanRelativeLimit
 
     ''' <summary>
     ''' The same for the fourth quarter of a long year, which has 53 - 39 = 14 weeks; enmQML plays
-    ''' no part here. LSame gives 5 and 9 (months of 5-4-5 weeks), LOneMore gives 5 and 10 (5-5-4),
+    ''' no part here. Weeks_5_4_5 gives 5 and 9 (months of 5-4-5 weeks), Weeks_5_5_4 gives 5 and 10 (5-5-4),
     ''' and any other value gives 4 and 9 (4-5-5).
     ''' </summary>
     Private Function MonthInQuarterToLongFiscal4thQuarterMonthFirstWeekOffset(ByVal intMonthInQuarter As Integer, ByVal enmL4QML As ZenvoRio.Configuration.ReportFilterLongFiscal4thQuarterMonthLengthsIdEnum) As Integer
@@ -260,8 +260,8 @@ Friend Module modTimeSpanRelativeLimit
 
    ''' <summary>
    ''' Returns weeks from the fiscal year start to the start of month intOffsetMonth (0 to 11):
-   ''' quarter index times 13 plus the in-quarter offset. Example: month 4 with L454 gives 13 + 4 =
-   ''' 17, and month 10 of a long year with LOneMore gives 39 + 5 = 44.
+   ''' quarter index times 13 plus the in-quarter offset. Example: month 4 with Weeks_4_5_4 gives 13 + 4 =
+   ''' 17, and month 10 of a long year with Weeks_5_5_4 gives 39 + 5 = 44.
    ''' </summary>
    Private Function MonthOffsetToFiscalMonthFirstWeekOffset(ByVal intOffsetMonth As Integer, _
                                                              ByVal blnIsLongYear As Boolean, _
@@ -337,7 +337,7 @@ Friend Module modTimeSpanRelativeLimit
         '*  the configured last day).
         Dim enmDayOfWeekId As ZenvoRio.Configuration.ReportFilterDayOfWeekIdEnum = _
            MyData.Configuration.ReportFilterLastDayOfWeek
-        Dim ewednesday As FirstDayOfWeek = _
+        Dim enmLastDay As FirstDayOfWeek = _
            SfConstants.ReportFilterDayOfWeekIdToFirstDayOfWeek(enmDayOfWeekId)
 
         '*  This function presumes that the configured day of week comes
@@ -354,8 +354,8 @@ Friend Module modTimeSpanRelativeLimit
         '*  contianing or preceding dtmDate.  If dtmDate is on the configured first
         '*  day of week then the answer is the day before this day as the first day of
         '*  the year is the first day after the last day of the immediately prior year.
-        Dim intWeekday As Integer = Weekday(dtmWeekLastDate, ewednesday)
-        ' Weekday returns 1 on the ewednesday day, so this lands on the latest such day on or
+        Dim intWeekday As Integer = Weekday(dtmWeekLastDate, enmLastDay)
+        ' Weekday returns 1 on the enmLastDay day, so this lands on the latest such day on or
         ' before the day preceding the reference month. Example with Saturday: a Tuesday gives 4,
         ' we go back 3 days to Saturday, and the year starts on the Sunday after. If that day is
         ' already a Saturday, the year starts on dtmReferenceFirst itself.
@@ -375,7 +375,7 @@ Friend Module modTimeSpanRelativeLimit
         '*  of the week).
         Dim enmDayOfWeekId As ZenvoRio.Configuration.ReportFilterDayOfWeekIdEnum = _
            MyData.Configuration.ReportFilterLastDayOfWeek
-        Dim ewednesday As FirstDayOfWeek = _
+        Dim enmLastDay As FirstDayOfWeek = _
            SfConstants.ReportFilterDayOfWeekIdToFirstDayOfWeek(enmDayOfWeekId)
 
         Dim dtmWeekLastDate As Date
@@ -387,8 +387,8 @@ Friend Module modTimeSpanRelativeLimit
         dtmWeekLastDate = DateAdd("d", -1, dtmReferenceFirst)
 
         '*  Roll back so as to be the fiscal year week containing dtmDate.
-        Dim intWeekday As Integer = Weekday(dtmWeekLastDate, ewednesday)
-        ' Picks the ewednesday day nearest to the day before the reference month. At Weekday 5 to
+        Dim intWeekday As Integer = Weekday(dtmWeekLastDate, enmLastDay)
+        ' Picks the enmLastDay day nearest to the day before the reference month. At Weekday 5 to
         ' 7 the next one is 3 to 1 days ahead, closer than going back 4 to 6 days. At 4, going
         ' back 3 beats going forward 4. Example with Saturday: a Wednesday gives 5 and moves
         ' forward 3 days, and a Tuesday gives 4 and moves back 3. The year start therefore lies
@@ -418,14 +418,14 @@ Friend Module modTimeSpanRelativeLimit
         '*  date of a new week).
         Dim enmDayOfWeekId As ZenvoRio.Configuration.ReportFilterDayOfWeekIdEnum = _
            MyData.Configuration.ReportFilterFirstDayOfWeek
-        Dim ewednesday As FirstDayOfWeek = _
+        Dim enmFirstDay As FirstDayOfWeek = _
            SfConstants.ReportFilterDayOfWeekIdToFirstDayOfWeek(enmDayOfWeekId)
 
         '*  Roll the reference date to the configured first day of week or forward and
         '*  then back to configured weekday, as needed to find the week containing the
         '*  reference date.
-        Dim intWeekday As Integer = Weekday(dtmReference, ewednesday)
-        ' The year starts on the first ewednesday day on or after dtmReference. Example with
+        Dim intWeekday As Integer = Weekday(dtmReference, enmFirstDay)
+        ' The year starts on the first enmFirstDay day on or after dtmReference. Example with
         ' Monday: a Wednesday gives 3 and advances 5 days, and a Monday is returned as is.
         If 1 < intWeekday Then
             '*  After the configured first day.  Advance to the first day of the
@@ -445,27 +445,27 @@ Friend Module modTimeSpanRelativeLimit
         '*  the reference date).
         Dim enmDayOfWeekId As ZenvoRio.Configuration.ReportFilterDayOfWeekIdEnum = _
            MyData.Configuration.ReportFilterFirstDayOfWeek
-        Dim ewednesday As FirstDayOfWeek = _
+        Dim enmFirstDay As FirstDayOfWeek = _
            SfConstants.ReportFilterDayOfWeekIdToFirstDayOfWeek(enmDayOfWeekId)
 
         '*  Determine the weekday of dtmReference.  If it is more than three days after
         '*  the configured week starting weekday then return the first date of the
         '*  next week, otherwise return the first date of the configured first
         '*  day of the week containing the reference day.
-        Dim intWeekday As Integer = Weekday(dtmReference, ewednesday)
+        Dim intWeekday As Integer = Weekday(dtmReference, enmFirstDay)
         ' The week containing dtmReference belongs to the new year when at least 4 of its days
         ' fall on or after dtmReference, which is Weekday 1 to 4, so the year may start up to 3
-        ' days before it. With Monday as ewednesday and January as the first month, this matches
+        ' days before it. With Monday as enmFirstDay and January as the first month, this matches
         ' the ISO 8601 week-year start. Example: a Thursday gives 4 and goes back 3 days, and a
         ' Friday gives 5 and goes forward 3.
         If intWeekday > 4 Then
             '*  5th day or later of the week.  Go to next week and return the first day of it.
-            Return DateAdd("d", 8 - Weekday(dtmReference, ewednesday), dtmReference)
+            Return DateAdd("d", 8 - Weekday(dtmReference, enmFirstDay), dtmReference)
 
         Else
             '*  1st through 4th day of the week.  Stay with the current week and return
             '*  its configured first day of the week.
-            Return DateAdd("d", 1 - Weekday(dtmReference, ewednesday), dtmReference)
+            Return DateAdd("d", 1 - Weekday(dtmReference, enmFirstDay), dtmReference)
 
         End If
 
@@ -633,7 +633,7 @@ Friend Module modTimeSpanRelativeLimit
         End If
         ' Last year always starts twelve calendar months earlier, so its months fill indexes 0 to
         ' 11 directly before this year's.
-        Dim dtmLastYearStart As Date = DateAdd("m", -12, dtmYearStart)
+        Dim dtmLastYearStart As Date = DateAdd("m", -m_intcMonthsPerYear, dtmYearStart)
       m_dtmLastYearStart = StartOfDayTime(dtmLastYearStart, enmStartOfDayTimeStyle)
 
       Dim intMonth As Integer
@@ -644,8 +644,8 @@ Friend Module modTimeSpanRelativeLimit
 
       Dim intQuarter As Integer
         For intQuarter = 0 To 3
-            m_adtmQuarters(intQuarter) = StartOfDayTime(DateAdd("m", (intQuarter * 3), dtmLastYearStart), enmStartOfDayTimeStyle)
-            m_adtmQuarters(m_intcQuartersPerYear + intQuarter) = StartOfDayTime(DateAdd("m", (intQuarter * 3), dtmYearStart), enmStartOfDayTimeStyle)
+            m_adtmQuarters(intQuarter) = StartOfDayTime(DateAdd("m", (intQuarter * m_intcMonthsPerQuarter), dtmLastYearStart), enmStartOfDayTimeStyle)
+            m_adtmQuarters(m_intcQuartersPerYear + intQuarter) = StartOfDayTime(DateAdd("m", (intQuarter * m_intcMonthsPerQuarter), dtmYearStart), enmStartOfDayTimeStyle)
         Next
     End Sub
 
@@ -733,8 +733,8 @@ Friend Module modTimeSpanRelativeLimit
       ' Each quarter's first month has an in-quarter offset of 0, so months 0, 3, 6 and 9 of each
       ' year start exactly on the 13-week quarter boundaries and can be copied.
       For intOffsetQuarter = 0 To 3
-         m_adtmQuarters(intOffsetQuarter) = m_adtmMonths(intOffsetQuarter * 3)
-         m_adtmQuarters(m_intcQuartersPerYear + intOffsetQuarter) = m_adtmMonths(m_intcMonthsPerYear + (intOffsetQuarter * 3))
+         m_adtmQuarters(intOffsetQuarter) = m_adtmMonths(intOffsetQuarter * m_intcMonthsPerQuarter)
+         m_adtmQuarters(m_intcQuartersPerYear + intOffsetQuarter) = m_adtmMonths(m_intcMonthsPerYear + (intOffsetQuarter * m_intcMonthsPerQuarter))
       Next
 
     End Sub
