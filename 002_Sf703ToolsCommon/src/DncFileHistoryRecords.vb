@@ -39,7 +39,7 @@ Public Class DncFileHistoryRecords
         ' This must run before the axis setup below. If the user accepts the 1-day view, the build
         ' switches the filter's DisplayMode, and every DisplayMode test after this line has to see
         ' the new mode.
-        oDataPoints = Me.BuildFileTranfersDataPointsSet( _
+        oDataPoints = Me.BuildFileTransfersDataPointsSet( _
                         enmContent, itemIssue, _
                         MEvDataPoints.StyleId.SevenDay, _
                         dtmUpdateTime)
@@ -233,7 +233,7 @@ Public Class DncFileHistoryRecords
     ''' dense and the user agrees, it returns the 1-day set instead. Returns Nothing for a missing
     ''' machine, no data, or a cancel.
     ''' </summary>
-    Private Function BuildFileTranfersDataPointsSet( _
+    Private Function BuildFileTransfersDataPointsSet( _
             ByVal enmContent As EFileTransferReportTypes, _
             ByVal itemStatus As ToolStripItem, _
             ByVal styleId As MEvDataPoints.StyleId, _
@@ -266,7 +266,7 @@ Public Class DncFileHistoryRecords
         If mt Is Nothing Then
             sb.AppendLine("The Machine Tool Connection that you specified when you requested this chart is not defined in the ZenvoRio database.")
             sb.AppendLine()
-            sb.AppendFormat("Machine Tool Connection id = {0}", strMachineSelection(0).ToString())
+            sb.AppendFormat("Machine Tool Connection id = {0}", strMachineSelection(0))
             MsgBox(sb.ToString, MsgBoxStyle.OkOnly, "Cannot Display Chart")
             itemStatus.Text = "Specified machine tool connection does not exist"
             Return Nothing
@@ -398,21 +398,21 @@ Public Class DncFileHistoryRecords
         Select Case enmContent
             Case EFileTransferReportTypes.Download
                 strBaseWhereClause &= " AND " & _
-                    "(" & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(5) & _
-                    " OR " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(15) & _
+                    "(" & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(DncFileHistoryRecord.EActionId.DownloadStartReceiving) & _
+                    " OR " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(DncFileHistoryRecord.EActionId.DownloadEndSuccessful) & _
                     ")"
             Case EFileTransferReportTypes.Upload
                 strBaseWhereClause &= " AND " & _
-                    "(" & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(11) & _
-                    " OR " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(14) & _
+                    "(" & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(DncFileHistoryRecord.EActionId.UploadEndSignaledNotCancelled) & _
+                    " OR " & Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(DncFileHistoryRecord.EActionId.UploadEndSuccessful) & _
                             ")"
             Case EFileTransferReportTypes.AllTransfers
                 strBaseWhereClause &= " AND " & _
                     "(" & _
-                    Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(5) & " OR " & _
-                    Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(15) & " OR " & _
-                    Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(11) & " OR " & _
-                    Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(14) & _
+                    Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(DncFileHistoryRecord.EActionId.DownloadStartReceiving) & " OR " & _
+                    Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(DncFileHistoryRecord.EActionId.DownloadEndSuccessful) & " OR " & _
+                    Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(DncFileHistoryRecord.EActionId.UploadEndSignaledNotCancelled) & " OR " & _
+                    Utility.SQLDelimit(DncFileHistoryRecord.EDbFields.Action.ToString) & " = " & CStr(DncFileHistoryRecord.EActionId.UploadEndSuccessful) & _
                             ")"
             Case Else
                 Return Nothing
@@ -686,18 +686,18 @@ Public Class DncFileHistoryRecords
     ''' </summary>
     Private Function BuildFileTransferGetDataPointsWhereClauseActionIdCondition(ByVal enmContent As EFileTransferReportTypes, _
             ByRef rstrCondition As String) As Boolean
-        Dim bStartFileTransferNeeded As Boolean
-        bStartFileTransferNeeded = False
-        Dim bCancelFileTransferNeeded As Boolean
-        bCancelFileTransferNeeded = False
+        Dim bDownloadNeeded As Boolean
+        bDownloadNeeded = False
+        Dim bUploadNeeded As Boolean
+        bUploadNeeded = False
         Select Case enmContent
             Case EFileTransferReportTypes.AllTransfers
-                bStartFileTransferNeeded = True
-                bCancelFileTransferNeeded = True
+                bDownloadNeeded = True
+                bUploadNeeded = True
             Case EFileTransferReportTypes.Download
-                bStartFileTransferNeeded = True
+                bDownloadNeeded = True
             Case EFileTransferReportTypes.Upload
-                bCancelFileTransferNeeded = True
+                bUploadNeeded = True
             Case Else
                 Return False
         End Select
@@ -716,11 +716,11 @@ Public Class DncFileHistoryRecords
                 ' Download takes 5, 15, 61–66, 69, 72 and 73. Upload takes 11, 14, 67, 68, 70, 71
                 ' and 74. Ids 75–79 go in for either.
                 Case 5, 15, 61 To 66, 69, 72, 73
-                    bActionIdRequired = bStartFileTransferNeeded
+                    bActionIdRequired = bDownloadNeeded
                 Case 11, 14, 67, 68, 70, 71, 74
-                    bActionIdRequired = bCancelFileTransferNeeded
+                    bActionIdRequired = bUploadNeeded
                 Case 75 To 79
-                    bActionIdRequired = (bStartFileTransferNeeded Or bCancelFileTransferNeeded)
+                    bActionIdRequired = (bDownloadNeeded Or bUploadNeeded)
                 Case Else
             End Select
             If bActionIdRequired Then

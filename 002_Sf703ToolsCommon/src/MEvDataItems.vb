@@ -75,14 +75,12 @@ Public Class MEvDataItems
         m_DictionaryById.Clear()
         m_DictionaryByDataItemNumber.Clear()
 
-        Dim strSql As String = "SELECT * FROM " & SQLDelimit(Me.TableName)
-
         Using cnActive As New System.Data.OleDb.OleDbConnection(DbConfig(DbConfiguration.EDbTypeId.PrimaryDb))
             cnActive.Open()
             Dim aCmd As OleDbCommand = cnActive.CreateCommand()
             aCmd.CommandText = "SELECT * FROM " & SQLDelimit(TableName)
 
-            Using drFileInfo As OleDbDataReader = aCmd.ExecuteReader()
+            Using drDataItem As OleDbDataReader = aCmd.ExecuteReader()
                 Dim intRecordId As Integer = Nothing
                 Dim strDataItemName As String = Nothing
                 Dim intDataItemNumber As Integer = Nothing
@@ -100,7 +98,7 @@ Public Class MEvDataItems
                 Dim strItemDataDescription As String = Nothing
                 Dim enmUtilizationRoleId As MEvConstants.EMEvUtilizationRoleId = Nothing
 
-                While drFileInfo.Read()
+                While drDataItem.Read()
                     ' The row variables are declared outside the loop, so each row resets them
                     ' to its defaults. A null or missing column then keeps the default instead
                     ' of the previous row's value.
@@ -121,11 +119,11 @@ Public Class MEvDataItems
                     strItemDataDescription = ""
                     enmUtilizationRoleId = MEvConstants.EMEvUtilizationRoleId.Information
 
-                    For intFieldIdx As Integer = 0 To drFileInfo.FieldCount - 1
-                        Dim blnIsNull As Boolean = drFileInfo.IsDBNull(intFieldIdx)
+                    For intFieldIdx As Integer = 0 To drDataItem.FieldCount - 1
+                        Dim blnIsNull As Boolean = drDataItem.IsDBNull(intFieldIdx)
                         Dim ofieldValue As Object = Nothing
-                        If Not blnIsNull Then ofieldValue = drFileInfo(intFieldIdx)
-                        Dim strFieldName As String = drFileInfo.GetName(intFieldIdx)
+                        If Not blnIsNull Then ofieldValue = drDataItem(intFieldIdx)
+                        Dim strFieldName As String = drDataItem.GetName(intFieldIdx)
                         Try
                             ' Enum.Parse throws for a column name outside EFieldName, and a
                             ' failed cast throws too. The empty Catch skips just that field
@@ -167,7 +165,7 @@ Public Class MEvDataItems
                             oValueList = GetValueListByRecordId(intRecordId, Me.Parent.SessionListDataItem)
                     End Select
 
-                    AddItem1(intRecordId, intDataItemNumber, strDataItemName, strLabel, blnRequiresIdentifier, strIdentifierName, enmIdentifierObjectTypeId, enmIdentifierObjectModeId, enmItemType, blnOkToModify, blnOkToRemove, enmValueTypeId, oValueList, blnHasItemData, enmItemDataTypeId, strItemDataDescription, enmUtilizationRoleId)
+                    AddItem(intRecordId, intDataItemNumber, strDataItemName, strLabel, blnRequiresIdentifier, strIdentifierName, enmIdentifierObjectTypeId, enmIdentifierObjectModeId, enmItemType, blnOkToModify, blnOkToRemove, enmValueTypeId, oValueList, blnHasItemData, enmItemDataTypeId, strItemDataDescription, enmUtilizationRoleId)
                 End While
 
             End Using
@@ -175,18 +173,18 @@ Public Class MEvDataItems
         End Using
         IsRefreshed = True
     End Sub
-    Private Function AddItem1(ByVal intRecordId As Integer, ByVal intDataItemNumber As Integer, ByVal strDataItemName As String, Optional ByVal strLabel As String = Nothing, Optional ByVal blnRequiresIdentifier As Boolean = Nothing, Optional ByVal strIdentifierName As String = Nothing, Optional ByVal enmIdentifierObjectTypeId As MEvConstants.EMEvIdentifierObjectTypeId = MEvConstants.EMEvIdentifierObjectTypeId.None, Optional ByVal enmIdentifierObjectModeId As MEvConstants.EMEvIdentifierObjectModeId = MEvConstants.EMEvIdentifierObjectModeId.Id, Optional ByVal enmDataItemTypeId As MEvConstants.EMEvDataItemTypeId = MEvConstants.EMEvDataItemTypeId.Singleton, Optional ByVal blnOkToModify As Boolean = Nothing, Optional ByVal blnOkToRemove As Boolean = Nothing, Optional ByVal enmValueTypeId As MEvConstants.EMEvValueTypeId = MEvConstants.EMEvValueTypeId.Generic, Optional ByRef oValueList As MEvValueList = Nothing, Optional ByVal blnHasItemData As Boolean = Nothing, Optional ByVal enmItemDataTypeId As MEvConstants.EMEvItemDataTypeId = MEvConstants.EMEvItemDataTypeId.Text, Optional ByVal strItemDataDescription As String = Nothing, Optional ByVal enmUtilizationRoleId As MEvConstants.EMEvUtilizationRoleId = MEvConstants.EMEvUtilizationRoleId.Information) As MEvDataItem
+    Private Function AddItem(ByVal intRecordId As Integer, ByVal intDataItemNumber As Integer, ByVal strDataItemName As String, Optional ByVal strLabel As String = Nothing, Optional ByVal blnRequiresIdentifier As Boolean = Nothing, Optional ByVal strIdentifierName As String = Nothing, Optional ByVal enmIdentifierObjectTypeId As MEvConstants.EMEvIdentifierObjectTypeId = MEvConstants.EMEvIdentifierObjectTypeId.None, Optional ByVal enmIdentifierObjectModeId As MEvConstants.EMEvIdentifierObjectModeId = MEvConstants.EMEvIdentifierObjectModeId.Id, Optional ByVal enmDataItemTypeId As MEvConstants.EMEvDataItemTypeId = MEvConstants.EMEvDataItemTypeId.Singleton, Optional ByVal blnOkToModify As Boolean = Nothing, Optional ByVal blnOkToRemove As Boolean = Nothing, Optional ByVal enmValueTypeId As MEvConstants.EMEvValueTypeId = MEvConstants.EMEvValueTypeId.Generic, Optional ByRef oValueList As MEvValueList = Nothing, Optional ByVal blnHasItemData As Boolean = Nothing, Optional ByVal enmItemDataTypeId As MEvConstants.EMEvItemDataTypeId = MEvConstants.EMEvItemDataTypeId.Text, Optional ByVal strItemDataDescription As String = Nothing, Optional ByVal enmUtilizationRoleId As MEvConstants.EMEvUtilizationRoleId = MEvConstants.EMEvUtilizationRoleId.Information) As MEvDataItem
 
-        Dim oControl As MEvDataItem = MEvDataItem.Create(intRecordId, intDataItemNumber, strDataItemName, strLabel, blnRequiresIdentifier, strIdentifierName, enmIdentifierObjectTypeId, enmIdentifierObjectModeId, enmDataItemTypeId, blnOkToModify, blnOkToRemove, enmValueTypeId, oValueList, blnHasItemData, enmItemDataTypeId, strItemDataDescription, enmUtilizationRoleId)
+        Dim oItem As MEvDataItem = MEvDataItem.Create(intRecordId, intDataItemNumber, strDataItemName, strLabel, blnRequiresIdentifier, strIdentifierName, enmIdentifierObjectTypeId, enmIdentifierObjectModeId, enmDataItemTypeId, blnOkToModify, blnOkToRemove, enmValueTypeId, oValueList, blnHasItemData, enmItemDataTypeId, strItemDataDescription, enmUtilizationRoleId)
 
         ' Dictionary.Add throws on a duplicate key, RecordId or DataItemNumber. The item is
         ' already in the list by then, and the exception leaves Refresh, so IsRefreshed stays
         ' False.
-        Me.Add(oControl)
-        m_DictionaryByKey.Add(oControl.KeyValue, oControl)
-        m_DictionaryById.Add(oControl.Properties.RecordId, oControl)
-        m_DictionaryByDataItemNumber.Add(oControl.Properties.DataItemNumber, oControl)
-        Return oControl
+        Me.Add(oItem)
+        m_DictionaryByKey.Add(oItem.KeyValue, oItem)
+        m_DictionaryById.Add(oItem.Properties.RecordId, oItem)
+        m_DictionaryByDataItemNumber.Add(oItem.Properties.DataItemNumber, oItem)
+        Return oItem
     End Function
 
 #Region "Initialize from Members table"

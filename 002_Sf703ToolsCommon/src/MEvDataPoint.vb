@@ -207,7 +207,7 @@ Public MustInherit Class MEvDataPoints
             dtmEndDate = dtmStartDate.AddDays(1)
         Else
             If DateAdd("d", -6, dtmUpdateTime.Date) < dtmStartDate Then dtmStartDate = DateAdd("d", -6, dtmUpdateTime.Date)
-            dtmEndDate = DateAdd("d", 7, dtmStartDate)
+            dtmEndDate = DateAdd("d", m_lngcNumberOfDays, dtmStartDate)
         End If
     End Sub
 

@@ -205,8 +205,7 @@ Public Class MEvStateDataPoint
   ''' </summary>
   Public Overrides ReadOnly Property ConsolidatedPoints As ObjectModel.ReadOnlyCollection(Of ChtDataPoint)
     Get
-      Dim listPoints As New List(Of ChtDataPoint)
-      Return listPoints.AsReadOnly
+      Return New List(Of ChtDataPoint)().AsReadOnly
     End Get
   End Property
 
@@ -255,7 +254,7 @@ Public Class MEvStateDataPoints
     End If
     dtmBeginTime = DateAdd("d", -6, dtmUpdateTime.Date)
     If dtmBeginTime < dtmStartDate Then dtmStartDate = dtmBeginTime
-    dtmEndTime = DateAdd("d", 7, dtmStartDate)
+    dtmEndTime = DateAdd("d", m_lngcNumberOfDays, dtmStartDate)
     m = New MEvStateDataPoints(dtmStartDate, dtmEndTime, Utility.Parameters.Filter.GetShift, styleId)
     If edi Is Nothing Then
       Return Nothing
@@ -310,28 +309,23 @@ Public Class MEvStateDataPoints
   ''' Nothing when no chart filter is set.
   ''' </summary>
   Public Function Make7DayDataPointsSet(ByVal dtmUpdateTime As DateTime) As Cht7DayDataPointsSet
-    Dim dpEmpty As ChtDataPoints = Nothing
+    Dim bdps As ChtDataPoints = Nothing
     Dim blnHasPriorEvent As Boolean
     Dim dpsEvents As List(Of MEvStateDataPoint)
-    Dim dtmDurationsSpanned As Boolean
-    Dim intDurationCount As Long
+    Dim blnDurationsSpanned As Boolean
     Dim dtmDurationEnd As DateTime
     Dim dtmDurationBegin As DateTime
     Dim i As Integer
     Dim oDurations() As Cht7DayDataCategory.Times
     Dim MEvDP As MEvStateDataPoint
-    Dim bdpDuration As ChtByDaysDataPoint
-    Dim bdpDurations As ChtByDaysDataPoints
     Dim dur As Cht7DayDataCategory.Times
-    Dim bdpNext As ChtByDaysDataPoint
-    Dim bdp7 As ChtByDaysDataPoint
     Dim intCount As Integer
     Dim oDuration As Cht7DayDataCategory.Times
     Dim oEndDuration As Cht7DayDataCategory.Times
     Dim bdpd As ChtByDaysDataPoints
     Dim dp7DDP As Cht7DayDataPoints
     Dim iCategoryNumber As Integer
-    Dim iCategoryNumberKey As Integer
+    Dim intPointCount As Integer
     Dim cat As Cht7DayDataCategory
     Dim dpLastDurationDataPoints As MEvStateDataPoint
     Dim r As Cht7DayDataPointsSet
@@ -354,7 +348,7 @@ Public Class MEvStateDataPoints
         If dtmNow < dtmDurationEnd Then dtmDurationEnd = dtmNow
         intCount = 0
         dpLastDurationDataPoints = Nothing
-        dtmDurationsSpanned = False
+        blnDurationsSpanned = False
         ' Stops when the events run out or the day has been filled up to its end.
         Do Until Not (0 < dpsEvents.Count And dtmDurationBegin < dtmDurationEnd)
           ' Indexed by category number, so numbers must lie in 0 to HighestNumber. The array is
@@ -367,14 +361,14 @@ Public Class MEvStateDataPoints
             ' the event goes back on the list.
             If dtmDurationEnd <= MEvDP.StateStart Then
               'end of data and duration
-              dtmDurationsSpanned = True
+              blnDurationsSpanned = True
               ' blnHasPriorEvent carries over from earlier days and is False only before the first
               ' event of the whole set.
               If blnHasPriorEvent And dtmDurationBegin < dtmDurationEnd Then
                 'last duration -- end of data within duration
                 oDuration.Init(dtmDurationBegin, dtmDurationEnd, MyBase.Style)
-                dpEmpty = Nothing
-                bdpDuration = dp7DDP.Add(dtmUpdateTime, oDuration.DisplayedStartTime, oDuration.EndTime, oDuration.DisplayedDuration, r.Categories.StandardMissingValue, dpEmpty)
+                bdps = Nothing
+                dp7DDP.Add(dtmUpdateTime, oDuration.DisplayedStartTime, oDuration.EndTime, oDuration.DisplayedDuration, r.Categories.StandardMissingValue, bdps)
                 dtmDurationBegin = dtmDurationEnd
               End If
             Else
@@ -385,8 +379,8 @@ Public Class MEvStateDataPoints
               If dtmDurationBegin < MEvDP.StateStart Then
                 If blnHasPriorEvent Then
                   dur.Init(dtmDurationBegin, MEvDP.StateStart, MyBase.Style)
-                  dpEmpty = Nothing
-                  bdpNext = dp7DDP.Add(dtmUpdateTime, dur.DisplayedStartTime, dur.EndTime, dur.DisplayedDuration, r.Categories.StandardMissingValue, dpEmpty)
+                  bdps = Nothing
+                  dp7DDP.Add(dtmUpdateTime, dur.DisplayedStartTime, dur.EndTime, dur.DisplayedDuration, r.Categories.StandardMissingValue, bdps)
                 Else
                   oDurations(r.Categories.StandardMissingValue.Number).Init(dtmDurationBegin, MEvDP.StateStart, MyBase.Style)
                 End If
@@ -397,11 +391,11 @@ Public Class MEvStateDataPoints
               ' duration.
               Select Case MEvDP.EvDataRecord.Value.RoleId
                 Case MEvConstants.EMEvValueRoleId.GoodPartEnd
-                  dtmDurationsSpanned = True
+                  blnDurationsSpanned = True
                 Case MEvConstants.EMEvValueRoleId.StateEndElapsedTime
-                  dtmDurationsSpanned = dtmDurationEnd < MEvDP.StateEnd
+                  blnDurationsSpanned = dtmDurationEnd < MEvDP.StateEnd
               End Select
-              If dtmDurationsSpanned Then
+              If blnDurationsSpanned Then
                 oDurations(MEvDP.Category.Number).Init(dtmDurationBegin, dtmDurationEnd, MyBase.Style)
               Else
                 ' GetCategory matched Category.Number to ValueId, so both lines index the same
@@ -415,7 +409,7 @@ Public Class MEvStateDataPoints
             For Each cat In r.Categories
               iCategoryNumber = cat.Number
               If 0 < oDurations(iCategoryNumber).DisplayedDuration.TotalSeconds Then
-                dpEmpty = Nothing
+                bdps = Nothing
                 ' Operator, shift, maintenance, setup and manual-change sessions are drawn without
                 ' their event. Production and unscheduled-downtime sessions, and all other
                 ' categories, carry the event.
@@ -425,18 +419,18 @@ Public Class MEvStateDataPoints
                       Case Cht7DayDataCategory.ESessionSeriesCategoryId.Operator, Cht7DayDataCategory.ESessionSeriesCategoryId.Shift
                       Case Cht7DayDataCategory.ESessionSeriesCategoryId.Maintenance, Cht7DayDataCategory.ESessionSeriesCategoryId.Setup, Cht7DayDataCategory.ESessionSeriesCategoryId.ManualStateChange
                       Case Cht7DayDataCategory.ESessionSeriesCategoryId.ProductionAndUnscheduledDowntime, Cht7DayDataCategory.ESessionSeriesCategoryId.UnscheduledDowntime
-                        dpEmpty = Me.ToBaseDataPoints(MEvDP)
+                        bdps = Me.ToBaseDataPoints(MEvDP)
                     End Select
                   Case Else
-                    dpEmpty = Me.ToBaseDataPoints(MEvDP)
+                    bdps = Me.ToBaseDataPoints(MEvDP)
                 End Select
-                bdp7 = dp7DDP.Add(dtmUpdateTime, oDurations(iCategoryNumber).DisplayedStartTime, oDurations(iCategoryNumber).EndTime, oDurations(iCategoryNumber).DisplayedDuration, cat, dpEmpty)
+                dp7DDP.Add(dtmUpdateTime, oDurations(iCategoryNumber).DisplayedStartTime, oDurations(iCategoryNumber).EndTime, oDurations(iCategoryNumber).DisplayedDuration, cat, bdps)
               End If
             Next cat
             blnHasPriorEvent = True
           End If
           ' Put the spanning event back at the front so the next day starts with it.
-          If dtmDurationsSpanned Then
+          If blnDurationsSpanned Then
             If 0 < dpsEvents.Count Then
               dpsEvents.Insert(0, MEvDP)
             Else
@@ -444,7 +438,6 @@ Public Class MEvStateDataPoints
             End If
             Exit Do
           End If
-          intDurationCount += 1
         Loop
 
         'add empty duration at end of source data
@@ -452,17 +445,16 @@ Public Class MEvStateDataPoints
           ' Runs when no event filled any part of this day, or after the last event has been used
           ' up.
           oEndDuration.Init(dtmDurationBegin, dtmDurationEnd, MyBase.Style)
-          dpEmpty = Nothing
-          dp7DDP.Add(dtmUpdateTime, oEndDuration.DisplayedStartTime, oEndDuration.EndTime, oEndDuration.DisplayedDuration, r.Categories.StandardMissingValue, dpEmpty)
+          bdps = Nothing
+          dp7DDP.Add(dtmUpdateTime, oEndDuration.DisplayedStartTime, oEndDuration.EndTime, oEndDuration.DisplayedDuration, r.Categories.StandardMissingValue, bdps)
         End If
       Next bdpd
 
       ' Pad every day to the largest point count so all days have the same number of points.
       i = 0
       For Each bdpd In r.DataPointsSet
-        bdpDurations = bdpd
-        iCategoryNumberKey = bdpDurations.Points.Count
-        If i < iCategoryNumberKey Then i = iCategoryNumberKey
+        intPointCount = bdpd.Points.Count
+        If i < intPointCount Then i = intPointCount
       Next bdpd
       For Each bdpd In r.DataPointsSet
         dp7DDP = TryCast(bdpd, Cht7DayDataPoints)
