@@ -69,7 +69,7 @@ Public Class AppConfiguration
     ''' A VB array bound is the highest index, so this holds one flag per PropertyEnum value
     ''' plus one extra slot, all starting False.
     ''' </summary>
-    Private _isPropertyInitialized(CType([Enum].GetValues(GetType(PropertyEnum)), Array).Length) As Boolean
+    Private _isPropertyInitialized([Enum].GetValues(GetType(PropertyEnum)).Length) As Boolean
 
     'root element
     Private Const strcRootName As String = "ZalvaNix"
@@ -133,9 +133,9 @@ Public Class AppConfiguration
     ''' </summary>
     Private Sub ExtractValues(parent As XElement)
         For Each elemChild As XElement In parent.Elements()
-            Dim stCCIKeyName As String = elemChild.Name.ToString.ToLower
+            Dim strChildName As String = elemChild.Name.ToString.ToLower
             For Each con As PropertyEnum In [Enum].GetValues(GetType(PropertyEnum))
-                If (con.ToString.Equals(stCCIKeyName, StringComparison.InvariantCultureIgnoreCase)) Then
+                If (con.ToString.Equals(strChildName, StringComparison.InvariantCultureIgnoreCase)) Then
                     Select Case con
                         Case PropertyEnum.Version
                             Version = elemChild.Value
@@ -193,7 +193,7 @@ Public Class AppConfiguration
                                     ' initialized and IsValid False.
                                     DbProviderId = CType(iVal, EDbProviderId)
                                 Catch exx As Exception
-                                    DbProviderId = CType(0, EDbProviderId)
+                                    DbProviderId = EDbProviderId.Undefined
                                 End Try
                             End If
                         Case PropertyEnum.DbConnectionMode

@@ -122,13 +122,12 @@ Partial Public Class MachineToolSelectWindow
             ' Cleared first so entries are never duplicated.
             .Items.Clear()
             If Me.Machines IsNot Nothing Then
-                Dim listboxItemCount As Integer
                 For Each mtBase As MachineToolBase In Me.Machines
                     Dim mt As MachineTool = TryCast(mtBase, MachineTool)
                     ' Only remote-request-enabled tools are listed; if the default is not
                     ' among them, nothing is preselected.
                     If mt IsNot Nothing AndAlso mt.IsRemoteRequestCommandEnabled Then
-                        listboxItemCount = .Items.Add(mt)
+                        .Items.Add(mt)
                         If mt.Equals(Me.DefaultSelection) Then
                             .SelectedItem = mt
                         End If

@@ -155,7 +155,7 @@ Namespace MachineEvent
 
                     For Each item As DataItem In Me.DataItems
 
-                        Dim nIndex As Integer = .Items.Add(item)
+                        .Items.Add(item)
 
                         ' Preselects by RecordId. A Nothing default matches nothing.
                         If item.Equals(DefaultSelection) Then .SelectedItem = item

@@ -83,7 +83,7 @@ Namespace MachineEvent
 
             ' Disposed in the Finally block. Fill opens and closes the connection itself.
             Dim dbConnection As New System.Data.OleDb.OleDbConnection( _
-             GlobalData.MyRoot.Configuration.DbConfig.ConnectionString(CType(0, Sf703ToolsCommon.DbConfiguration.EDbTypeId)))
+             GlobalData.MyRoot.Configuration.DbConfig.ConnectionString(Sf703ToolsCommon.DbConfiguration.EDbTypeId.PrimaryDb))
             Try
 
                 Dim strSql As String = _

@@ -436,7 +436,7 @@ Public Class EventData
                     If strText.Length > 0 Then
                         oProfile.SaveEntryString(strSection, _
                                                  EntryName(EntryIdEnum.IdentifierText), _
-                                                 strText.ToString)
+                                                 strText)
                     End If
             End Select
 
@@ -625,11 +625,11 @@ Public Class EventData
             Select Case v.DataTypeId
                 Case ValueBase.ValueDataTypeIdEnum.FloatValue
                     ' Missing entries read as 0 or "". The result is boxed with the matching type.
-                    Return CType(oProfile.GetEntryDouble(strSection, EntryName(EntryIdEnum.ValueDataFloat), 0), Double)
+                    Return oProfile.GetEntryDouble(strSection, EntryName(EntryIdEnum.ValueDataFloat), 0)
                 Case ValueBase.ValueDataTypeIdEnum.IntegerValue
-                    Return CType(oProfile.GetEntryInteger(strSection, EntryName(EntryIdEnum.ValueDataInteger), 0), Integer)
+                    Return oProfile.GetEntryInteger(strSection, EntryName(EntryIdEnum.ValueDataInteger), 0)
                 Case ValueBase.ValueDataTypeIdEnum.TextValue
-                    Return CType(oProfile.GetEntryString(strSection, EntryName(EntryIdEnum.ValueDataText), ""), String)
+                    Return oProfile.GetEntryString(strSection, EntryName(EntryIdEnum.ValueDataText), "")
             End Select
 
             ' Unknown data types give "".
@@ -649,15 +649,13 @@ Public Class EventData
 
                 Select Case .ItemDataTypeId
                     Case DataItem.ItemDataTypeIdEnum.FloatValue
-                        Dim rItem As Double = oProfile.GetEntryDouble(strSection, _
-                                                                      EntryName(EntryIdEnum.ItemDataFloat), _
-                                                                      0)
-                        Me.ItemData = CType(rItem, Object)
+                        Me.ItemData = oProfile.GetEntryDouble(strSection, _
+                                                              EntryName(EntryIdEnum.ItemDataFloat), _
+                                                              0)
                     Case DataItem.ItemDataTypeIdEnum.IntegerValue
-                        Dim iItem As Integer = oProfile.GetEntryInteger(strSection, _
-                                                                        EntryName(EntryIdEnum.ItemDataInteger), _
-                                                                        0)
-                        Me.ItemData = CType(iItem, Object)
+                        Me.ItemData = oProfile.GetEntryInteger(strSection, _
+                                                               EntryName(EntryIdEnum.ItemDataInteger), _
+                                                               0)
                     Case DataItem.ItemDataTypeIdEnum.TextValue
                         Me.ItemData = oProfile.GetEntryString(strSection, _
                                                               EntryName(EntryIdEnum.ItemDataText), _

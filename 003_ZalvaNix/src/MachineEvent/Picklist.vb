@@ -84,7 +84,7 @@ Public Class Picklist
         Me.Clear()
         Me.ById.Clear()
         Try
-            Using conn As New OleDb.OleDbConnection(GlobalData.MyRoot.Configuration.DbConfig.ConnectionString(Nothing))
+            Using conn As New OleDb.OleDbConnection(GlobalData.MyRoot.Configuration.DbConfig.ConnectionString(Sf703ToolsCommon.DbConfiguration.EDbTypeId.PrimaryDb))
                 Try
                     ' RecordId is an Integer, so it is formatted as a bare number. With RecordId 7
                     ' this gives SELECT * FROM [ME2PicklistValue] WHERE [ListRecordId] = 7 ORDER
@@ -188,8 +188,7 @@ Public Class Picklists
     End Sub
 
     Public Shared Function Create() As Picklists
-        Dim newPicklists As New Picklists
-        Return newPicklists
+        Return New Picklists
     End Function
 
     Public ReadOnly Property RecordIdFieldName() As String
@@ -233,7 +232,6 @@ Public Class Picklists
         Dim Id As Integer = 0
         Dim Name As String = ""
         For Each dc As System.Data.DataColumn In dcs
-            Dim found As Boolean = False
             For Each idx As ColumnEnum In System.Enum.GetValues(GetType(ColumnEnum))
                 If (idx.ToString.Equals(dc.Caption, System.StringComparison.InvariantCultureIgnoreCase)) Then
                     Dim objValue As Object = dr(dc)
@@ -249,7 +247,6 @@ Public Class Picklists
                         End Select
                     End If
                 End If
-                If found Then Exit For
             Next
         Next
         Return Picklist.Create(Id, Name)

@@ -45,8 +45,7 @@ Public Class StateLists
     End Sub
 
     Public Shared Function Create() As StateLists
-        Dim result As New StateLists
-        Return result
+        Return New StateLists
     End Function
 
     Public Sub Refresh()

@@ -42,7 +42,6 @@ Public Class StateValue
         ' state values do not currently have a DataTypeName in ME2StateValue.
         ' If/when this changes, dataTypeId should be derived from dataTypeName (or use an enum for state dataTypeId in ME2StateValue)
         For Each dc As DataColumn In dcs
-            Dim dataFound As Boolean = False
             For Each vc As ColumnEnum In [Enum].GetValues(GetType(ColumnEnum))
                 ' Columns are matched by caption against ValueBase.ColumnEnum names, ignoring
                 ' case. Columns with no match are skipped.
@@ -65,7 +64,6 @@ Public Class StateValue
                         End Select
                     End If
                 End If
-                If dataFound Then Exit For
             Next
         Next
 
@@ -97,8 +95,7 @@ Public Class StateValues
     End Sub
 
     Public Shared Function Create(ByVal owner As StateList) As StateValues
-        Dim result As New StateValues(owner)
-        Return result
+        Return New StateValues(owner)
     End Function
 
     Public Property Owner() As StateList

@@ -85,13 +85,13 @@ Namespace Membership
                     ' the member id is a parameter.
                     Dim CommandText As String = String.Format("SELECT * FROM [{0}] WHERE [{1}] IN (SELECT [{2}] FROM [{3}] WHERE [{4}] = ?)", Me.Containers.TableName, Me.Containers.IdFieldName, Me.Containers.ContainerIdFieldName, Me.TableName, Me.Members.MemberIdFieldName)
                     Debug.Print(CommandText)
-                    Using MyCommand As New OleDbDataAdapter(CommandText, MyConnection)
+                    Using MyAdapter As New OleDbDataAdapter(CommandText, MyConnection)
                         ' OleDb binds parameters by position, so this single value fills the only
                         ' ? and its name is not matched.
-                        MyCommand.SelectCommand.Parameters.AddWithValue("@MemberId", Me.ActiveMember.Id)
+                        MyAdapter.SelectCommand.Parameters.AddWithValue("@MemberId", Me.ActiveMember.Id)
                         Using MyDataset As New DataSet()
                             Try
-                                MyCommand.Fill(MyDataset)
+                                MyAdapter.Fill(MyDataset)
                                 ' Leaving here still disposes the dataset, adapter and connection
                                 ' through their Using blocks.
                                 If MyDataset.Tables.Count = 0 Then Exit Sub
