@@ -137,18 +137,18 @@ Partial Public Class MainWindow
         Dim WarningMsg As String = ""
 
         IsEnabledWarnOnSubmit = False
-        Dim phvlbi As HistoryItem = Nothing
+        Dim newestHistoryItem As HistoryItem = Nothing
         Try
             ' Row 0 is the newest event because UpdateHistory inserts at index 0. An empty list
             ' throws here, and that is treated the same as having no history.
-            phvlbi = TryCast(HistoryListView.Items.GetItemAt(0), HistoryItem)
+            newestHistoryItem = TryCast(HistoryListView.Items.GetItemAt(0), HistoryItem)
         Catch ex As Exception
-            phvlbi = Nothing
+            newestHistoryItem = Nothing
         End Try
         Dim ProposedSession As MachineEvent.SessionValue = TryCast(CurrentValue, MachineEvent.SessionValue)
         ' With no history, every value type gets the first-event message. It only carries the
         ' submit warning when a session value other than Open is proposed.
-        If phvlbi Is Nothing Then
+        If newestHistoryItem Is Nothing Then
             If ProposedSession Is Nothing Then
                 WarningMsg = "You are creating the first event since starting " & My.Application.Info.Title
             ElseIf ProposedSession.Role = MachineEvent.SessionValue.RoleEnum.Open Then
@@ -161,7 +161,7 @@ Partial Public Class MainWindow
             WarningVisibility = Visibility.Visible
         ElseIf EventData.DataItem IsNot Nothing AndAlso EventData.DataItem.ValueTypeId = MachineEvent.MdiValue.ValueTypeIdEnum.Session Then
             If Not ProposedSession Is Nothing Then
-                Select Case phvlbi.ValueRoleId
+                Select Case newestHistoryItem.ValueRoleId
                     ' After Closed, a Mark or Close warns; an Open is the expected next step and
                     ' does not warn.
                     Case EMEvValueRoleId.SessionClose
@@ -332,10 +332,10 @@ Partial Public Class MainWindow
 
                 If hvdi Is Nothing Then
                     Dim IsDisplayEvent As Boolean = False
-                    Dim listView As New GridView
-                    Dim bindings As GridViewColumn = Nothing
+                    Dim view As New GridView
+                    Dim column As GridViewColumn = Nothing
 
-                    listView.AllowsColumnReorder = False
+                    view.AllowsColumnReorder = False
 
                     ' Only Session and State items have named events, so only they get the Event
                     ' column and the Value and Data columns.
@@ -346,43 +346,43 @@ Partial Public Class MainWindow
                     End Select
 
                     If IsDisplayEvent Then
-                        bindings = New GridViewColumn
-                        bindings.Header = "Event"
+                        column = New GridViewColumn
+                        column.Header = "Event"
                         ' NaN lets a GridViewColumn size to its content.
-                        bindings.Width = Double.NaN
-                        bindings.DisplayMemberBinding = New Binding("EventName")
-                        listView.Columns.Add(bindings)
+                        column.Width = Double.NaN
+                        column.DisplayMemberBinding = New Binding("EventName")
+                        view.Columns.Add(column)
                     End If
 
-                    bindings = New GridViewColumn
-                    bindings.Header = "Time"
-                    bindings.Width = Double.NaN
-                    bindings.DisplayMemberBinding = New Binding("EventTime")
-                    listView.Columns.Add(bindings)
+                    column = New GridViewColumn
+                    column.Header = "Time"
+                    column.Width = Double.NaN
+                    column.DisplayMemberBinding = New Binding("EventTime")
+                    view.Columns.Add(column)
 
                     If EventData.DataItem.RequiresIdentifier Then
-                        bindings = New GridViewColumn
-                        bindings.Header = EventData.DataItem.IdentifierName
-                        bindings.Width = Double.NaN
-                        bindings.DisplayMemberBinding = New Binding("IdentifierName")
-                        listView.Columns.Add(bindings)
+                        column = New GridViewColumn
+                        column.Header = EventData.DataItem.IdentifierName
+                        column.Width = Double.NaN
+                        column.DisplayMemberBinding = New Binding("IdentifierName")
+                        view.Columns.Add(column)
 
                         ' Only DNC file identifiers have a version to show.
                         Select Case EventData.DataItem.IdentifierObjectTypeId
                             Case MachineEvent.IdentifierObjectInterface.TypeIdEnum.DncFile
-                                bindings = New GridViewColumn
-                                bindings.Header = "Version"
-                                bindings.DisplayMemberBinding = New Binding("IdentifierVersion")
-                                listView.Columns.Add(bindings)
+                                column = New GridViewColumn
+                                column.Header = "Version"
+                                column.DisplayMemberBinding = New Binding("IdentifierVersion")
+                                view.Columns.Add(column)
                         End Select
                     End If
 
                     If EventData.DataItem.HasItemData Then
-                        bindings = New GridViewColumn
-                        bindings.Header = EventData.DataItem.ItemDataDescription
-                        bindings.Width = Double.NaN
-                        bindings.DisplayMemberBinding = New Binding("ItemData")
-                        listView.Columns.Add(bindings)
+                        column = New GridViewColumn
+                        column.Header = EventData.DataItem.ItemDataDescription
+                        column.Width = Double.NaN
+                        column.DisplayMemberBinding = New Binding("ItemData")
+                        view.Columns.Add(column)
                     End If
 
                     If IsDisplayEvent Then
@@ -412,21 +412,21 @@ Partial Public Class MainWindow
                         ' The Value and Data columns are added only if at least one value in the
                         ' list carries data. Otherwise they would always be empty.
                         If ValueIsDefined Then
-                            bindings = New GridViewColumn
-                            bindings.Header = "Value"
-                            bindings.Width = Double.NaN
-                            bindings.DisplayMemberBinding = New Binding("ValueDescription")
-                            listView.Columns.Add(bindings)
+                            column = New GridViewColumn
+                            column.Header = "Value"
+                            column.Width = Double.NaN
+                            column.DisplayMemberBinding = New Binding("ValueDescription")
+                            view.Columns.Add(column)
 
-                            bindings = New GridViewColumn
-                            bindings.Header = "Data"
-                            bindings.Width = Double.NaN
-                            bindings.DisplayMemberBinding = New Binding("ValueData")
-                            listView.Columns.Add(bindings)
+                            column = New GridViewColumn
+                            column.Header = "Data"
+                            column.Width = Double.NaN
+                            column.DisplayMemberBinding = New Binding("ValueData")
+                            view.Columns.Add(column)
                         End If
                     End If
 
-                    HistoryListView.View = listView
+                    HistoryListView.View = view
                 Else
                     hvdi.Recover(HistoryListView)
                 End If
@@ -452,14 +452,14 @@ Partial Public Class MainWindow
             Dim view As New GridView
             view.AllowsColumnReorder = False
             Dim f As Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinitionsFactory = Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinitionsFactory.Create(EventData.DataItem)
-            Dim slvd As Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinitions = f.GetRecordColumnDefinitions(Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinitions.TypeId.ListView)
+            Dim definitions As Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinitions = f.GetRecordColumnDefinitions(Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinitions.TypeId.ListView)
 
-            For Each bindings As Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinition In slvd.Items
-                Dim bind As New GridViewColumn
-                bind.Header = bindings.Header
-                bind.Width = Double.NaN
-                bind.DisplayMemberBinding = New Binding(bindings.BindingSource)
-                view.Columns.Add(bind)
+            For Each definition As Sf703ToolsCommon.MEvSessionHistoryListViewData.ColumnDefinition In definitions.Items
+                Dim column As New GridViewColumn
+                column.Header = definition.Header
+                column.Width = Double.NaN
+                column.DisplayMemberBinding = New Binding(definition.BindingSource)
+                view.Columns.Add(column)
             Next
 
             sl.View = view
@@ -509,9 +509,9 @@ Partial Public Class MainWindow
     ''' removing index 10 drops the oldest, leaving 10. Nothing is recorded while the list has no
     ''' view set up.
     ''' </summary>
-    Private Sub UpdateHistory(ByVal outputTime As Date)
+    Private Sub UpdateHistory(ByVal eventTime As Date)
         If Not HistoryListView.View Is Nothing Then
-            Dim p As HistoryItem = MakeHistoryItem(outputTime)
+            Dim p As HistoryItem = MakeHistoryItem(eventTime)
             If Not p Is Nothing Then
                 HistoryListView.Items.Insert(0, p)
                 If HistoryListView.Items.Count > conHistorySize Then
@@ -552,10 +552,6 @@ Partial Public Class MainWindow
 
                 If SelectedTreeViewItemSessionValue Is Nothing Then
                 Else
-                    Dim MarkSessionValuePendingDefault As MachineEvent.SessionValue = Nothing
-                    If SelectedTreeViewItemSessionValue.Role = MachineEvent.SessionValue.RoleEnum.Mark Then
-                        MarkSessionValuePendingDefault = SelectedTreeViewItemSessionValue
-                    End If
                     Debug.Print(SelectedTreeViewItemSessionValue.ToString)
 
                     Dim bIsProposedSessionRoleClose As Boolean = False
@@ -590,10 +586,10 @@ Partial Public Class MainWindow
                     End If
 
                     ' select default item based on selected session role
-                    Dim selectedDefaultTviMark As TreeViewItem = Nothing
-                    Dim selectedDefaultTviOpen As TreeViewItem = Nothing
-                    Dim selectedDefaultTviClose As MachineEvent.SessionValue = Nothing
-                    Dim selectedDefaultTviClose_TreeViewItem As TreeViewItem = Nothing
+                    Dim defaultOpenTvi As TreeViewItem = Nothing
+                    Dim defaultCloseTvi As TreeViewItem = Nothing
+                    Dim nextMarkValue As MachineEvent.SessionValue = Nothing
+                    Dim nextMarkTvi As TreeViewItem = Nothing
 
                     Dim stk As Stack(Of Object) = New Stack(Of Object)
 
@@ -623,21 +619,21 @@ Partial Public Class MainWindow
                                         ' popped wins. Pop order is the reverse of push order
                                         ' within each level.
                                         If (v.Role = MachineEvent.SessionValue.RoleEnum.Open) And (v.IsDefault = True) Then
-                                            selectedDefaultTviMark = selectedTVI
+                                            defaultOpenTvi = selectedTVI
                                         End If
                                     ElseIf bIsProposedSessionRoleOpen Then
                                         Select Case v.Role
                                             Case MachineEvent.SessionValue.RoleEnum.Mark
-                                                If selectedDefaultTviClose Is Nothing Then
-                                                    selectedDefaultTviClose = v
-                                                    selectedDefaultTviClose_TreeViewItem = selectedTVI
-                                                ElseIf (v.SortPosition < selectedDefaultTviClose.SortPosition) Then
-                                                    selectedDefaultTviClose = v
-                                                    selectedDefaultTviClose_TreeViewItem = selectedTVI
+                                                If nextMarkValue Is Nothing Then
+                                                    nextMarkValue = v
+                                                    nextMarkTvi = selectedTVI
+                                                ElseIf (v.SortPosition < nextMarkValue.SortPosition) Then
+                                                    nextMarkValue = v
+                                                    nextMarkTvi = selectedTVI
                                                 End If
                                             Case MachineEvent.SessionValue.RoleEnum.Close
                                                 If (v.IsDefault = True) Then
-                                                    selectedDefaultTviOpen = selectedTVI
+                                                    defaultCloseTvi = selectedTVI
                                                 End If
                                         End Select
                                     ElseIf bIsProposedSessionRoleMark Then
@@ -648,17 +644,17 @@ Partial Public Class MainWindow
                                                 ' proposal is 7; from 7 there is no later Mark, so
                                                 ' the default Close is used.
                                                 If (SelectedTreeViewItemSessionValue.SortPosition < v.SortPosition) Then
-                                                    If selectedDefaultTviClose Is Nothing Then
-                                                        selectedDefaultTviClose = v
-                                                        selectedDefaultTviClose_TreeViewItem = selectedTVI
-                                                    ElseIf (v.SortPosition < selectedDefaultTviClose.SortPosition) Then
-                                                        selectedDefaultTviClose = v
-                                                        selectedDefaultTviClose_TreeViewItem = selectedTVI
+                                                    If nextMarkValue Is Nothing Then
+                                                        nextMarkValue = v
+                                                        nextMarkTvi = selectedTVI
+                                                    ElseIf (v.SortPosition < nextMarkValue.SortPosition) Then
+                                                        nextMarkValue = v
+                                                        nextMarkTvi = selectedTVI
                                                     End If
                                                 End If
                                             Case MachineEvent.SessionValue.RoleEnum.Close
                                                 If (v.IsDefault = True) Then
-                                                    selectedDefaultTviOpen = selectedTVI
+                                                    defaultCloseTvi = selectedTVI
                                                 End If
                                         End Select
                                     End If
@@ -690,13 +686,13 @@ Partial Public Class MainWindow
 
                     If bIsProposedSessionRoleClose Then
                         ' the close case: select the default open
-                        selectedDefaultTvi = selectedDefaultTviMark
+                        selectedDefaultTvi = defaultOpenTvi
                     ElseIf bIsProposedSessionRoleOpen Or bIsProposedSessionRoleMark Then
                         ' open or mark: select the first following mark, otherwise the default close
-                        If Not selectedDefaultTviClose_TreeViewItem Is Nothing Then
-                            selectedDefaultTvi = selectedDefaultTviClose_TreeViewItem
-                        ElseIf Not selectedDefaultTviOpen Is Nothing Then
-                            selectedDefaultTvi = selectedDefaultTviOpen
+                        If Not nextMarkTvi Is Nothing Then
+                            selectedDefaultTvi = nextMarkTvi
+                        ElseIf Not defaultCloseTvi Is Nothing Then
+                            selectedDefaultTvi = defaultCloseTvi
                         End If
                     End If
                     If Not selectedDefaultTvi Is Nothing Then

@@ -281,7 +281,7 @@ Partial Public Class MainWindow
 
                 If idObj Is Nothing Then
 
-                    Dim pls As MachineEvent.PicklistSelection = EventData.DataItem.PicklistSelectionIdentifer
+                    Dim pls As MachineEvent.PicklistSelection = EventData.DataItem.PicklistSelectionIdentifier
                     If pls Is Nothing OrElse pls.SelectedPicklist Is Nothing Then
 
                         Me.SelectedIdentifier(di) = EventData.IdentifierText
@@ -425,7 +425,7 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' The history row of the event just submitted, taken from EventData.
     ''' </summary>
-    Private Function MakeHistoryItem(ByVal outputTime As Date) As HistoryItem
+    Private Function MakeHistoryItem(ByVal eventTime As Date) As HistoryItem
         Dim v As ValueBase = If(CType(EventData.SessionValue, ValueBase), EventData.StateValue)
         Dim hasData As Boolean = v IsNot Nothing AndAlso v.HasData
         Dim dnc As DncFile = TryCast(EventData.IdentifierObject, DncFile)
@@ -434,7 +434,7 @@ Partial Public Class MainWindow
             roleId = {MEvConstants.EMEvValueRoleId.SessionOpen, MEvConstants.EMEvValueRoleId.SessionMark, MEvConstants.EMEvValueRoleId.SessionClose}(EventData.SessionValue.Role)
         End If
         Return New HistoryItem(If(v Is Nothing, "", v.ToString),
-                               outputTime,
+                               eventTime,
                                If(EventData.IdentifierObject Is Nothing, EventData.IdentifierText, EventData.IdentifierObject.ToString(IdentifierObjectInterface.ModeIdEnum.Name)),
                                If(dnc Is Nothing, "", dnc.Version),
                                If(EventData.ItemData Is Nothing, "", EventData.ItemData.ToString),
@@ -481,32 +481,32 @@ Partial Public Class MainWindow
         Debug.Print("Before Clear: Filter List View: MinWidth = " & FilteredSessionsListView.MinWidth & ", MinHeight = " & FilteredSessionsListView.MinHeight)
         Debug.Print("Before Clear: Filter List View: ActualWidth = " & FilteredSessionsListView.ActualWidth & ", ActualHeight = " & FilteredSessionsListView.ActualHeight)
 
-        Dim idv As Boolean = Me.IsValidForEdit
-        ' r1 counts unedited sessions only and supplies the date span and total. r2 counts edited
-        ' sessions only and supplies just their count.
-        Dim r1 As Sf703ToolsCommon.MEvDateRange = Nothing
-        Dim r2 As Sf703ToolsCommon.MEvDateRange = Nothing
+        Dim canEdit As Boolean = Me.IsValidForEdit
+        ' defaultRange counts unedited sessions only and supplies the date span and total.
+        ' editedRange counts edited sessions only and supplies just their count.
+        Dim defaultRange As Sf703ToolsCommon.MEvDateRange = Nothing
+        Dim editedRange As Sf703ToolsCommon.MEvDateRange = Nothing
 
-        If idv Then
-            r1 = Sf703ToolsCommon.Utility.MyData.MachineEventHandler.DataRecords.GetDateRange(
+        If canEdit Then
+            defaultRange = Sf703ToolsCommon.Utility.MyData.MachineEventHandler.DataRecords.GetDateRange(
                 di,
                 mt,
                 Sf703ToolsCommon.MEvDataRecords.EEditedFilter.DefaultOnly
             )
-            r2 = Sf703ToolsCommon.Utility.MyData.MachineEventHandler.DataRecords.GetDateRange(
+            editedRange = Sf703ToolsCommon.Utility.MyData.MachineEventHandler.DataRecords.GetDateRange(
                 di,
                 mt,
                 Sf703ToolsCommon.MEvDataRecords.EEditedFilter.EditedOnly
             )
         End If
 
-        If r1 IsNot Nothing Then
+        If defaultRange IsNot Nothing Then
             ' The date setters also move the filter start and end, and TotalSessions resets the
             ' filtered count, so each refresh starts with the filter covering the full recorded
             ' range.
-            Me.FirstDateAndTime = r1.BeginDate
-            Me.LastDateAndTime = r1.EndDate
-            Me.TotalSessions = r1.SessionCount
+            Me.FirstDateAndTime = defaultRange.BeginDate
+            Me.LastDateAndTime = defaultRange.EndDate
+            Me.TotalSessions = defaultRange.SessionCount
         Else
             ' With no range, the filter collapses to now..now and both totals read zero.
             Me.FirstDateAndTime = DateTime.Now
@@ -514,16 +514,16 @@ Partial Public Class MainWindow
             Me.TotalSessions = 0
         End If
 
-        If r2 IsNot Nothing Then
-            Me.EditedTotalSessions = r2.SessionCount
+        If editedRange IsNot Nothing Then
+            Me.EditedTotalSessions = editedRange.SessionCount
         Else
             Me.EditedTotalSessions = 0
         End If
 
         ' The filter buttons are enabled only when the selection can be edited.
-        Me.SelectFilterEndButton.IsEnabled = idv
-        Me.SelectFilterStartButton.IsEnabled = idv
-        Me.ApplyFilterDateTimeButton.IsEnabled = idv
+        Me.SelectFilterEndButton.IsEnabled = canEdit
+        Me.SelectFilterStartButton.IsEnabled = canEdit
+        Me.ApplyFilterDateTimeButton.IsEnabled = canEdit
 
         UpdateEditSelectedSessionButton()
         ' Must run after the date setters above, because it reads the filter dates they have just

@@ -43,7 +43,7 @@ Namespace MachineEvent
         Private _identifierHandler As IdentifierHandlerInterface = Nothing
         Private _sessionList As SessionList = Nothing
         Private _stateList As StateList = Nothing
-        Private _picklistSelectionIdentifer As PicklistSelection = Nothing
+        Private _picklistSelectionIdentifier As PicklistSelection = Nothing
         Private _picklistSelectionItemData As PicklistSelection = Nothing
 #End Region
 
@@ -309,7 +309,7 @@ Namespace MachineEvent
             Get
                 Select Case Me.ValueTypeId
                     Case MdiValue.ValueTypeIdEnum.Session
-                        Select Case CType(UtilizationRoleId, UtilizationRoleIdEnum)
+                        Select Case UtilizationRoleId
                             Case UtilizationRoleIdEnum.InterruptProduction
                                 Return "Interrupt Production"
 
@@ -321,7 +321,7 @@ Namespace MachineEvent
 
                             Case UtilizationRoleIdEnum.Information, _
                                  UtilizationRoleIdEnum.Production
-                                Return CType(UtilizationRoleId, UtilizationRoleIdEnum).ToString()
+                                Return UtilizationRoleId.ToString()
 
                             Case Else
                                 Return ""
@@ -449,7 +449,7 @@ Namespace MachineEvent
         ''' Users and DNC_Files return Nothing here. Every other type, including None, gets a cached
         ''' identifier picklist.
         ''' </summary>
-        ReadOnly Property PicklistSelectionIdentifer() As PicklistSelection
+        ReadOnly Property PicklistSelectionIdentifier() As PicklistSelection
             Get
                 Select Case Me.IdentifierObjectTypeId
                     Case IdentifierObjectInterface.TypeIdEnum.User, _
@@ -457,8 +457,8 @@ Namespace MachineEvent
                         Return Nothing
 
                     Case Else
-                        If _picklistSelectionIdentifer Is Nothing Then _picklistSelectionIdentifer = PicklistSelection.GetPicklist(Me, PicklistClient.ClientTypeEnum.DataItemIdentifier)
-                        Return _picklistSelectionIdentifer
+                        If _picklistSelectionIdentifier Is Nothing Then _picklistSelectionIdentifier = PicklistSelection.GetPicklist(Me, PicklistClient.ClientTypeEnum.DataItemIdentifier)
+                        Return _picklistSelectionIdentifier
                 End Select
             End Get
         End Property
